@@ -149,6 +149,8 @@ Partial Public Class Form1
 
         factivate = True
         Me.Invoke(my_dlg_Button5, "中断")
+        ' 比較モード: 履歴は作らず、コピー元とコピー先 (履歴があれば最新の履歴) を比較する
+        Dim bCompare As Boolean = Me.Invoke(my_dlg_CheckBox8_Checked)
 
         For i = 0 To Me.Invoke(my_dlg_TabControl1_TabPages_Count) - 1
             Dim sz_to As String '格納先
@@ -214,7 +216,7 @@ Partial Public Class Form1
                 ' numbered subfolders under "<destination>\_PritaLix履歴". Once their count reaches
                 ' nrireki, the lowest is renamed to highest+1 and reused. For example, with
                 ' nrireki 3 and folders 1,2,3, folder 1 becomes 4 and this run copies into 4.
-                If stProject2(i).nrireki > 1 And nDir = 0 Then
+                If stProject2(i).nrireki > 1 And nDir = 0 And Not bCompare Then
                     Dim oldi As Integer = -1
                     sz_from = sz_log + "\" + "_PritaLix履歴" '履歴を作成するは、コピー元フォルダの
                     Try
@@ -249,6 +251,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(sz_from) Then
                                 Call myPrintLine(1, "  ※ " + sz_from + "履歴用フォルダの作成に失敗しました。 このフォルダのコピーを中断しました。")
                                 nCopyError(idxTarget) += 1
+                                FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
                                 Continue For
                             End If
                             start_y = 1
@@ -262,6 +265,7 @@ Partial Public Class Form1
                             If Not Directory.Exists(sz_from + "\" + start_y.ToString) Then
                                 Call myPrintLine(1, "  ※ " + sz_from + "\" + start_y.ToString + "履歴用フォルダの作成に失敗しました。 このフォルダのコピーを中断しました。")
                                 nCopyError(idxTarget) += 1
+                                FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
                                 Continue For
                             End If
                         End If
@@ -290,7 +294,7 @@ Partial Public Class Form1
 
                 'コピー先 ToLog
                 sz_to = ""
-                If nDir = 1 Then '戻し
+                If nDir = 1 Or bCompare Then '戻し
                     sz_to = stProject2(i).szTo '来歴先
                     ' A restore with history reads from the highest-numbered generation under
                     ' szTo. If there is no generation, the tab counts one copy error and is
@@ -312,6 +316,7 @@ Partial Public Class Form1
 
                                     nCopyError(idxTarget) += 1
 
+                                    FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
                                     Continue For
 
                                 End If
@@ -321,6 +326,7 @@ Partial Public Class Form1
 
                                 nCopyError(idxTarget) += 1
 
+                                FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
                                 Continue For
 
                             End If
@@ -334,7 +340,13 @@ Partial Public Class Form1
 
                     End If
                 End If
-                If nDir = 1 Then '戻し
+                If bCompare Then
+                    szFrom = stProject2(i).szFrom
+                    szTo = sz_to
+                    rc = CopyFolderFileVF(stProject2(i).szFrom, sz_to, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmackDelete, _
+                                        stProject2(i).fAskDel, stProject2(i).bRecycle, stProject2(i).fTimeStump <> 0, stProject2(i).fVerify, _
+                                        stProject2(i).arrTarget, stProject2(i).arrTargetXor)
+                ElseIf nDir = 1 Then '戻し
 
                     szFrom = sz_to '来歴先
                     szTo = sz_log

@@ -289,7 +289,7 @@ Partial Public Class Form1
             Dim subfolderx As String = ""
             Do
                 If lfolder = 0 Then Exit Do
-                If Mid(folder, lfolder, 1) = "\" Then Exit Do
+                If Mid(folder, lfolder, 1) = "\" Or Mid(folder, lfolder, 1) = "/" Then Exit Do
                 subfolderx = Mid(folder, lfolder, 1) & subfolderx
                 lfolder -= 1
             Loop
@@ -320,7 +320,7 @@ Partial Public Class Form1
             If fext = "jpg" Or fext = "jpeg" Or fext = "tif" Then
                 ' This bitmap is disposed before the file is opened again below. Image.FromFile
                 ' keeps the file locked until disposal.
-                Using YourBitmap As System.Drawing.Bitmap = CType(System.Drawing.Image.FromFile(full), System.Drawing.Bitmap)
+                Using YourBitmap As System.Drawing.Bitmap = CType(System.Drawing.Image.FromFile(full.Replace("\"c, IO.Path.DirectorySeparatorChar)), System.Drawing.Bitmap)
                     If YourBitmap.Width > size Or YourBitmap.Height > size Then
                         bmp_w = YourBitmap.Width
                         bmp_h = YourBitmap.Height
@@ -347,12 +347,12 @@ Partial Public Class Form1
             Dim fpath As String = My.Application.Info.DirectoryPath & "\temp.jpg"
             Using YourBitmap As System.Drawing.Bitmap = New System.Drawing.Bitmap(w, h)
                 Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(YourBitmap)
-                Dim img As New Bitmap(full)
+                Dim img As New Bitmap(full.Replace("\"c, IO.Path.DirectorySeparatorChar))
                 g.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
                 g.DrawImage(img, 0, 0, w, h)
                 img.Dispose()
                 g.Dispose()
-                YourBitmap.Save(fpath, System.Drawing.Imaging.ImageFormat.Jpeg)
+                YourBitmap.Save(fpath.Replace("\"c, IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Jpeg)
                 Dim fi As New IO.FileInfo(fpath)
                 ' The source timestamps are copied so that the scaled copy keeps the original
                 ' dates.
@@ -583,7 +583,7 @@ myError1:
     ''' A path ending in "\" yields an empty string.
     ''' </summary>
     Private Function getLastPath(lvl As Integer, sz As String) As String
-        Dim strArray As String() = sz.Split("\"c)
+        Dim strArray As String() = sz.Split("\"c, "/"c)
         Return strArray(strArray.Length - 1)
     End Function
 

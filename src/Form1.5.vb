@@ -419,7 +419,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Button15_Click(sender As Object, e As EventArgs)
+    Private Sub Button15_Click(sender As Object, e As EventArgs) Handles Button15.Click
         Dim sz As String
 
         sz = TextBox2.Text
@@ -778,11 +778,15 @@ Partial Public Class Form1
 
 
     Private Sub exitTasktray()
+        ' Under Mono, showing the minimized window raises Resize while it still reads as minimized,
+        ' and Form1_Resize would hide it again; so it is not heard until the window is restored.
+        RemoveHandler Me.Resize, AddressOf Form1_Resize
         Me.Visible = True
 
         If Me.WindowState = FormWindowState.Minimized Then
             Me.WindowState = FormWindowState.Normal
         End If
+        AddHandler Me.Resize, AddressOf Form1_Resize
         Me.Activate()
 
         NotifyIcon1.Visible = False

@@ -31,6 +31,26 @@ Partial Public Class Form1
     Dim lastnode As TreeNode
 
     ' メイン- UI操作デリゲート実行メソッド名,ｰ デリゲート名 =  "_" + デリゲートインスタンス名を定義する。 
+    Delegate Sub pt_dlg_Button5(ByVal str As String)
+    Delegate Sub pt_dlg_Button6_Enabled(ByVal b As Boolean)
+    Delegate Sub pt_dlg_saveTab(ByVal idx As Integer)
+    Delegate Sub pt_dlg_TabControl1_SelectedIndex(ByVal idx As Integer)
+    Delegate Function pt_dlg_TabControl1_TabPages_Count() As Integer
+    Delegate Sub pt_dlg_TabControl1_Enabled(ByVal b As Boolean)
+    Delegate Function pt_dlg_ComboBox1_SelectedIndex() As Integer
+    Delegate Function pt_dlg_TextBox5_Text() As String
+    Delegate Sub pt_dlg_TextBox5_Focus()
+    Delegate Sub pt_dlg_TextBox6_Text(ByVal sz As String)
+    Delegate Sub pt_dlg_TextBox6_Enabled(ByVal b As Boolean)
+    Delegate Sub pt_dlg_Timer1_Enabled(ByVal b As Boolean)
+    Delegate Function pt_dlg_CheckBox8_Checked() As Boolean
+    Delegate Function pt_dlg_TextBox5a_Text() As String
+    Delegate Function pt_dlg_TextBox8a_Text() As String
+    Delegate Function pt_dlg_TextBox10a_Text() As String
+    Delegate Sub pt_dlg_TextBox11_Add(ByVal tab As Integer, ByVal sz As String, ByVal full As String)
+    Delegate Sub pt_dlg_TextBox11_update(ByVal c As Integer)
+    Delegate Sub pt_dlg_TextBox11_Clear(ByVal tab As Integer, ByVal sdir As String)
+    Delegate Sub pt_dlg_setNode(ByVal tab As Integer)
     Dim my_dlg_Button5 As New pt_dlg_Button5(AddressOf _dlg_Button5)
     Dim my_dlg_Button6_Enabled As New pt_dlg_Button6_Enabled(AddressOf _dlg_Button6_Enabled)
     Dim my_dlg_saveTab As New pt_dlg_saveTab(AddressOf _dlg_saveTab)
@@ -266,9 +286,9 @@ Partial Public Class Form1
                 arrRoot(tab) = full
                 arrDirS(tab) = full
                 Try
-                    Dim n As Integer = full.LastIndexOf("\")
+                    Dim n As Integer = full.LastIndexOfAny(New Char() {"\"c, "/"c})
                     If n >= 0 Then
-                        ' Keeps the parent part of the root path, including the backslash, so it
+                        ' Keeps the parent part of the root path, including the separator, so it
                         ' can be put in front of TreeView FullPath later. Example: "C:\data\src"
                         ' has its last "\" at index 7, so Left(full, 8) gives "C:\data\".
                         arrDirS(tab) = Strings.Left(full, n + 1)
@@ -319,8 +339,617 @@ Partial Public Class Form1
 
 #Region " Windows フォーム デザイナで生成されたコード "
 
+    'Windows フォーム デザイナで必要です。
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Me.TabControl1 = New System.Windows.Forms.TabControl()
+        Me.TabPage1 = New System.Windows.Forms.TabPage()
+        Me.TabPage2 = New System.Windows.Forms.TabPage()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.Button1 = New System.Windows.Forms.Button()
+        Me.dir = New System.Windows.Forms.Label()
+        Me.Button3 = New System.Windows.Forms.Button()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.TextBox2 = New System.Windows.Forms.TextBox()
+        Me.Button2 = New System.Windows.Forms.Button()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.TextBox3 = New System.Windows.Forms.TextBox()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.TextBox4 = New System.Windows.Forms.TextBox()
+        Me.Button15 = New System.Windows.Forms.Button()
+        Me.CheckBox9 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox1 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox3 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox4 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox2 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox6 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox7 = New System.Windows.Forms.CheckBox()
+        Me.CheckBox8 = New System.Windows.Forms.CheckBox()
+        Me.Label5 = New System.Windows.Forms.Label()
+        Me.TextBox9 = New System.Windows.Forms.TextBox()
+        Me.Label6 = New System.Windows.Forms.Label()
+        Me.ComboBox1 = New System.Windows.Forms.ComboBox()
+        Me.GroupBox1 = New System.Windows.Forms.GroupBox()
+        Me.Button8 = New System.Windows.Forms.Button()
+        Me.TextBox5 = New System.Windows.Forms.TextBox()
+        Me.TextBox5a = New System.Windows.Forms.TextBox()
+        Me.Button9 = New System.Windows.Forms.Button()
+        Me.TextBox8 = New System.Windows.Forms.TextBox()
+        Me.TextBox8a = New System.Windows.Forms.TextBox()
+        Me.Button11 = New System.Windows.Forms.Button()
+        Me.TextBox10 = New System.Windows.Forms.TextBox()
+        Me.TextBox10a = New System.Windows.Forms.TextBox()
+        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.Label7 = New System.Windows.Forms.Label()
+        Me.NumericUpDown1 = New System.Windows.Forms.NumericUpDown()
+        Me.Label8 = New System.Windows.Forms.Label()
+        Me.NumericUpDown2 = New System.Windows.Forms.NumericUpDown()
+        Me.Button5 = New System.Windows.Forms.Button()
+        Me.Button6 = New System.Windows.Forms.Button()
+        Me.Button7 = New System.Windows.Forms.Button()
+        Me.Button4 = New System.Windows.Forms.Button()
+        Me.Button10 = New System.Windows.Forms.Button()
+        Me.Button13 = New System.Windows.Forms.Button()
+        Me.ListView1 = New System.Windows.Forms.ListView()
+        Me.TextBox6 = New System.Windows.Forms.TextBox()
+        Me.TextBox7 = New System.Windows.Forms.TextBox()
+        Me.Label9 = New System.Windows.Forms.Label()
+        Me.Label10 = New System.Windows.Forms.Label()
+        Me.TreeView1 = New System.Windows.Forms.TreeView()
+        Me.Button12 = New System.Windows.Forms.Button()
+        Me.Button14 = New System.Windows.Forms.Button()
+        Me.CheckBox5 = New System.Windows.Forms.CheckBox()
+        Me.ColumnHeader1 = CType(New System.Windows.Forms.ColumnHeader(), System.Windows.Forms.ColumnHeader)
+        Me.Timer1 = New System.Windows.Forms.Timer(Me.components)
+        Me.NotifyIcon1 = New System.Windows.Forms.NotifyIcon(Me.components)
+        Me.ContextMenuStrip1 = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.ToolStripMenuItem1 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ToolStripMenuItem2 = New System.Windows.Forms.ToolStripMenuItem()
+        Me.ContextMenuStrip2 = New System.Windows.Forms.ContextMenuStrip(Me.components)
+        Me.閉じるToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.BackgroundWorker1 = New System.ComponentModel.BackgroundWorker()
+        Me.BackgroundWorker2 = New System.ComponentModel.BackgroundWorker()
+        Me.TabControl1.SuspendLayout()
+        Me.GroupBox1.SuspendLayout()
+        Me.GroupBox2.SuspendLayout()
+        Me.ContextMenuStrip1.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'TabControl1
+        '
+        Me.TabControl1.Controls.Add(Me.TabPage1)
+        Me.TabControl1.Controls.Add(Me.TabPage2)
+        Me.TabControl1.Location = New System.Drawing.Point(8, 8)
+        Me.TabControl1.Size = New System.Drawing.Size(824, 26)
+        Me.TabControl1.Name = "TabControl1"
+        '
+        'TabPage1
+        '
+        Me.TabPage1.Text = "無題"
+        Me.TabPage1.Name = "TabPage1"
+        '
+        'TabPage2
+        '
+        Me.TabPage2.Text = "無題"
+        Me.TabPage2.Name = "TabPage2"
+        '
+        'Label1
+        '
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(8, 44)
+        Me.Label1.Text = "コピー元"
+        Me.Label1.Name = "Label1"
+        '
+        'TextBox1
+        '
+        Me.TextBox1.AllowDrop = True
+        Me.TextBox1.Location = New System.Drawing.Point(76, 40)
+        Me.TextBox1.Size = New System.Drawing.Size(472, 23)
+        Me.TextBox1.Tag = "1"
+        Me.TextBox1.Name = "TextBox1"
+        '
+        'Button1
+        '
+        Me.Button1.Location = New System.Drawing.Point(554, 39)
+        Me.Button1.Size = New System.Drawing.Size(78, 25)
+        Me.Button1.Tag = "1"
+        Me.Button1.Text = "参照..."
+        Me.Button1.Name = "Button1"
+        '
+        'dir
+        '
+        Me.dir.Font = New System.Drawing.Font("Microsoft Sans Serif", 14.0!)
+        Me.dir.Location = New System.Drawing.Point(76, 66)
+        Me.dir.Size = New System.Drawing.Size(30, 26)
+        Me.dir.Text = "↓"
+        Me.dir.Name = "dir"
+        '
+        'Button3
+        '
+        Me.Button3.Location = New System.Drawing.Point(112, 67)
+        Me.Button3.Size = New System.Drawing.Size(90, 25)
+        Me.Button3.Tag = "1"
+        Me.Button3.Text = "方向切替"
+        Me.Button3.Name = "Button3"
+        '
+        'Label2
+        '
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(8, 100)
+        Me.Label2.Text = "コピー先"
+        Me.Label2.Name = "Label2"
+        '
+        'TextBox2
+        '
+        Me.TextBox2.AllowDrop = True
+        Me.TextBox2.Location = New System.Drawing.Point(76, 96)
+        Me.TextBox2.Size = New System.Drawing.Size(472, 23)
+        Me.TextBox2.Tag = "1"
+        Me.TextBox2.Name = "TextBox2"
+        '
+        'Button2
+        '
+        Me.Button2.Location = New System.Drawing.Point(554, 95)
+        Me.Button2.Size = New System.Drawing.Size(78, 25)
+        Me.Button2.Tag = "1"
+        Me.Button2.Text = "参照..."
+        Me.Button2.Name = "Button2"
+        '
+        'Label3
+        '
+        Me.Label3.AutoSize = True
+        Me.Label3.Location = New System.Drawing.Point(8, 132)
+        Me.Label3.Text = "名前"
+        Me.Label3.Name = "Label3"
+        '
+        'TextBox3
+        '
+        Me.TextBox3.Location = New System.Drawing.Point(76, 128)
+        Me.TextBox3.Size = New System.Drawing.Size(200, 23)
+        Me.TextBox3.Tag = "1"
+        Me.TextBox3.Name = "TextBox3"
+        '
+        'Label4
+        '
+        Me.Label4.AutoSize = True
+        Me.Label4.Location = New System.Drawing.Point(290, 132)
+        Me.Label4.Text = "履歴数"
+        Me.Label4.Name = "Label4"
+        '
+        'TextBox4
+        '
+        Me.TextBox4.Location = New System.Drawing.Point(346, 128)
+        Me.TextBox4.Size = New System.Drawing.Size(40, 23)
+        Me.TextBox4.Tag = "1"
+        Me.TextBox4.Name = "TextBox4"
+        '
+        'Button15
+        '
+        Me.Button15.Location = New System.Drawing.Point(392, 127)
+        Me.Button15.Size = New System.Drawing.Size(100, 25)
+        Me.Button15.Tag = "1"
+        Me.Button15.Text = "履歴フォルダ"
+        Me.Button15.Name = "Button15"
+        '
+        'CheckBox9
+        '
+        Me.CheckBox9.AutoSize = True
+        Me.CheckBox9.Location = New System.Drawing.Point(500, 130)
+        Me.CheckBox9.Tag = "1"
+        Me.CheckBox9.Text = "履歴モード"
+        Me.CheckBox9.Name = "CheckBox9"
+        '
+        'CheckBox1
+        '
+        Me.CheckBox1.AutoSize = True
+        Me.CheckBox1.Location = New System.Drawing.Point(8, 158)
+        Me.CheckBox1.Tag = "1"
+        Me.CheckBox1.Text = "新しいファイルのみ上書き"
+        Me.CheckBox1.Name = "CheckBox1"
+        '
+        'CheckBox3
+        '
+        Me.CheckBox3.AutoSize = True
+        Me.CheckBox3.Enabled = False
+        Me.CheckBox3.Location = New System.Drawing.Point(210, 158)
+        Me.CheckBox3.Tag = "1"
+        Me.CheckBox3.Text = "3秒以内は同じとみなす"
+        Me.CheckBox3.Name = "CheckBox3"
+        '
+        'CheckBox4
+        '
+        Me.CheckBox4.AutoSize = True
+        Me.CheckBox4.Location = New System.Drawing.Point(420, 158)
+        Me.CheckBox4.Tag = "1"
+        Me.CheckBox4.Text = "ベリファイ"
+        Me.CheckBox4.Name = "CheckBox4"
+        '
+        'CheckBox2
+        '
+        Me.CheckBox2.AutoSize = True
+        Me.CheckBox2.Location = New System.Drawing.Point(8, 184)
+        Me.CheckBox2.Tag = "1"
+        Me.CheckBox2.Text = "コピー元に無いものを削除"
+        Me.CheckBox2.Name = "CheckBox2"
+        '
+        'CheckBox6
+        '
+        Me.CheckBox6.AutoSize = True
+        Me.CheckBox6.Enabled = False
+        Me.CheckBox6.Location = New System.Drawing.Point(210, 184)
+        Me.CheckBox6.Tag = "1"
+        Me.CheckBox6.Text = "フォルダ削除前に確認"
+        Me.CheckBox6.Name = "CheckBox6"
+        '
+        'CheckBox7
+        '
+        Me.CheckBox7.AutoSize = True
+        Me.CheckBox7.Location = New System.Drawing.Point(390, 184)
+        Me.CheckBox7.Tag = "1"
+        Me.CheckBox7.Text = "ごみ箱"
+        Me.CheckBox7.Name = "CheckBox7"
+        '
+        'CheckBox8
+        '
+        Me.CheckBox8.AutoSize = True
+        Me.CheckBox8.Location = New System.Drawing.Point(480, 184)
+        Me.CheckBox8.Tag = "1"
+        Me.CheckBox8.Text = "比較モード"
+        Me.CheckBox8.Name = "CheckBox8"
+        '
+        'Label5
+        '
+        Me.Label5.AutoSize = True
+        Me.Label5.Location = New System.Drawing.Point(8, 214)
+        Me.Label5.Text = "フィルタ"
+        Me.Label5.Name = "Label5"
+        '
+        'TextBox9
+        '
+        Me.TextBox9.Location = New System.Drawing.Point(76, 210)
+        Me.TextBox9.Size = New System.Drawing.Size(556, 23)
+        Me.TextBox9.Tag = "1"
+        Me.TextBox9.Name = "TextBox9"
+        '
+        'Label6
+        '
+        Me.Label6.AutoSize = True
+        Me.Label6.Location = New System.Drawing.Point(8, 244)
+        Me.Label6.Text = "実行モード"
+        Me.Label6.Name = "Label6"
+        '
+        'ComboBox1
+        '
+        Me.ComboBox1.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ComboBox1.Location = New System.Drawing.Point(76, 240)
+        Me.ComboBox1.Size = New System.Drawing.Size(150, 23)
+        Me.ComboBox1.Tag = "1"
+        Me.ComboBox1.Name = "ComboBox1"
+        '
+        'GroupBox1
+        '
+        Me.GroupBox1.Controls.Add(Me.Button8)
+        Me.GroupBox1.Controls.Add(Me.TextBox5)
+        Me.GroupBox1.Controls.Add(Me.TextBox5a)
+        Me.GroupBox1.Controls.Add(Me.Button9)
+        Me.GroupBox1.Controls.Add(Me.TextBox8)
+        Me.GroupBox1.Controls.Add(Me.TextBox8a)
+        Me.GroupBox1.Controls.Add(Me.Button11)
+        Me.GroupBox1.Controls.Add(Me.TextBox10)
+        Me.GroupBox1.Controls.Add(Me.TextBox10a)
+        Me.GroupBox1.Location = New System.Drawing.Point(8, 268)
+        Me.GroupBox1.Size = New System.Drawing.Size(400, 108)
+        Me.GroupBox1.Tag = "1"
+        Me.GroupBox1.Text = "予約"
+        Me.GroupBox1.Name = "GroupBox1"
+        '
+        'Button8
+        '
+        Me.Button8.Location = New System.Drawing.Point(8, 20)
+        Me.Button8.Size = New System.Drawing.Size(60, 25)
+        Me.Button8.Text = "曜日"
+        Me.Button8.Name = "Button8"
+        '
+        'TextBox5
+        '
+        Me.TextBox5.Location = New System.Drawing.Point(74, 21)
+        Me.TextBox5.ReadOnly = True
+        Me.TextBox5.Size = New System.Drawing.Size(316, 23)
+        Me.TextBox5.Name = "TextBox5"
+        '
+        'TextBox5a
+        '
+        Me.TextBox5a.Location = New System.Drawing.Point(74, 21)
+        Me.TextBox5a.Size = New System.Drawing.Size(316, 23)
+        Me.TextBox5a.Visible = False
+        Me.TextBox5a.Name = "TextBox5a"
+        '
+        'Button9
+        '
+        Me.Button9.Location = New System.Drawing.Point(8, 48)
+        Me.Button9.Size = New System.Drawing.Size(60, 25)
+        Me.Button9.Text = "時刻"
+        Me.Button9.Name = "Button9"
+        '
+        'TextBox8
+        '
+        Me.TextBox8.Location = New System.Drawing.Point(74, 49)
+        Me.TextBox8.ReadOnly = True
+        Me.TextBox8.Size = New System.Drawing.Size(316, 23)
+        Me.TextBox8.Name = "TextBox8"
+        '
+        'TextBox8a
+        '
+        Me.TextBox8a.Location = New System.Drawing.Point(74, 49)
+        Me.TextBox8a.Size = New System.Drawing.Size(316, 23)
+        Me.TextBox8a.Visible = False
+        Me.TextBox8a.Name = "TextBox8a"
+        '
+        'Button11
+        '
+        Me.Button11.Location = New System.Drawing.Point(8, 76)
+        Me.Button11.Size = New System.Drawing.Size(60, 25)
+        Me.Button11.Text = "日付"
+        Me.Button11.Name = "Button11"
+        '
+        'TextBox10
+        '
+        Me.TextBox10.Location = New System.Drawing.Point(74, 77)
+        Me.TextBox10.ReadOnly = True
+        Me.TextBox10.Size = New System.Drawing.Size(316, 23)
+        Me.TextBox10.Name = "TextBox10"
+        '
+        'TextBox10a
+        '
+        Me.TextBox10a.Location = New System.Drawing.Point(74, 77)
+        Me.TextBox10a.Size = New System.Drawing.Size(316, 23)
+        Me.TextBox10a.Visible = False
+        Me.TextBox10a.Name = "TextBox10a"
+        '
+        'GroupBox2
+        '
+        Me.GroupBox2.Controls.Add(Me.Label7)
+        Me.GroupBox2.Controls.Add(Me.NumericUpDown1)
+        Me.GroupBox2.Controls.Add(Me.Label8)
+        Me.GroupBox2.Controls.Add(Me.NumericUpDown2)
+        Me.GroupBox2.Location = New System.Drawing.Point(416, 268)
+        Me.GroupBox2.Size = New System.Drawing.Size(216, 108)
+        Me.GroupBox2.Tag = "1"
+        Me.GroupBox2.Text = "サイズ"
+        Me.GroupBox2.Name = "GroupBox2"
+        '
+        'Label7
+        '
+        Me.Label7.AutoSize = True
+        Me.Label7.Location = New System.Drawing.Point(8, 28)
+        Me.Label7.Text = "zip (MB)"
+        Me.Label7.Name = "Label7"
+        '
+        'NumericUpDown1
+        '
+        Me.NumericUpDown1.Location = New System.Drawing.Point(120, 24)
+        Me.NumericUpDown1.Maximum = New Decimal(New Integer() {300, 0, 0, 0})
+        Me.NumericUpDown1.Size = New System.Drawing.Size(80, 23)
+        Me.NumericUpDown1.Name = "NumericUpDown1"
+        '
+        'Label8
+        '
+        Me.Label8.AutoSize = True
+        Me.Label8.Location = New System.Drawing.Point(8, 62)
+        Me.Label8.Text = "JPEG長辺 (px)"
+        Me.Label8.Name = "Label8"
+        '
+        'NumericUpDown2
+        '
+        Me.NumericUpDown2.Increment = New Decimal(New Integer() {100, 0, 0, 0})
+        Me.NumericUpDown2.Location = New System.Drawing.Point(120, 58)
+        Me.NumericUpDown2.Maximum = New Decimal(New Integer() {3000, 0, 0, 0})
+        Me.NumericUpDown2.Size = New System.Drawing.Size(80, 23)
+        Me.NumericUpDown2.Name = "NumericUpDown2"
+        '
+        'Button5
+        '
+        Me.Button5.Location = New System.Drawing.Point(8, 386)
+        Me.Button5.Size = New System.Drawing.Size(160, 32)
+        Me.Button5.Text = "コピー開始"
+        Me.Button5.Name = "Button5"
+        '
+        'Button6
+        '
+        Me.Button6.Location = New System.Drawing.Point(174, 386)
+        Me.Button6.Size = New System.Drawing.Size(80, 32)
+        Me.Button6.Text = "ログ"
+        Me.Button6.Name = "Button6"
+        '
+        'Button7
+        '
+        Me.Button7.Location = New System.Drawing.Point(260, 386)
+        Me.Button7.Size = New System.Drawing.Size(80, 32)
+        Me.Button7.Tag = "1"
+        Me.Button7.Text = "タブ削除"
+        Me.Button7.Name = "Button7"
+        '
+        'Button4
+        '
+        Me.Button4.Location = New System.Drawing.Point(346, 386)
+        Me.Button4.Size = New System.Drawing.Size(90, 32)
+        Me.Button4.Tag = "1"
+        Me.Button4.Text = "ジョブ選択"
+        Me.Button4.Name = "Button4"
+        '
+        'Button10
+        '
+        Me.Button10.Location = New System.Drawing.Point(442, 386)
+        Me.Button10.Size = New System.Drawing.Size(70, 32)
+        Me.Button10.Text = "ヘルプ"
+        Me.Button10.Name = "Button10"
+        '
+        'Button13
+        '
+        Me.Button13.Location = New System.Drawing.Point(518, 386)
+        Me.Button13.Size = New System.Drawing.Size(114, 32)
+        Me.Button13.Text = "ツリー表示"
+        Me.Button13.Name = "Button13"
+        '
+        'ListView1
+        '
+        Me.ListView1.Columns.AddRange(New System.Windows.Forms.ColumnHeader() {Me.ColumnHeader1})
+        Me.ListView1.Location = New System.Drawing.Point(640, 40)
+        Me.ListView1.Size = New System.Drawing.Size(192, 378)
+        Me.ListView1.View = System.Windows.Forms.View.Details
+        Me.ListView1.Name = "ListView1"
+        '
+        'ColumnHeader1
+        '
+        Me.ColumnHeader1.Text = "保存済みのジョブ"
+        Me.ColumnHeader1.Width = 170
+        '
+        'TextBox6
+        '
+        Me.TextBox6.Location = New System.Drawing.Point(8, 426)
+        Me.TextBox6.ReadOnly = True
+        Me.TextBox6.Size = New System.Drawing.Size(1132, 23)
+        Me.TextBox6.Name = "TextBox6"
+        '
+        'TextBox7
+        '
+        Me.TextBox7.Location = New System.Drawing.Point(8, 454)
+        Me.TextBox7.ReadOnly = True
+        Me.TextBox7.Size = New System.Drawing.Size(824, 23)
+        Me.TextBox7.Name = "TextBox7"
+        '
+        'Label9
+        '
+        Me.Label9.Location = New System.Drawing.Point(0, 480)
+        Me.Label9.Size = New System.Drawing.Size(840, 24)
+        Me.Label9.Text = "フォルダバックアップ PritaLix"
+        Me.Label9.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
+        Me.Label9.Name = "Label9"
+        '
+        'Label10
+        '
+        Me.Label10.AutoSize = True
+        Me.Label10.Location = New System.Drawing.Point(848, 14)
+        Me.Label10.Text = "コピーしたフォルダ"
+        Me.Label10.Name = "Label10"
+        '
+        'TreeView1
+        '
+        Me.TreeView1.Location = New System.Drawing.Point(848, 40)
+        Me.TreeView1.Size = New System.Drawing.Size(292, 340)
+        Me.TreeView1.Name = "TreeView1"
+        '
+        'Button12
+        '
+        Me.Button12.Location = New System.Drawing.Point(848, 386)
+        Me.Button12.Size = New System.Drawing.Size(100, 32)
+        Me.Button12.Text = "開く"
+        Me.Button12.Name = "Button12"
+        '
+        'Button14
+        '
+        Me.Button14.Location = New System.Drawing.Point(954, 386)
+        Me.Button14.Size = New System.Drawing.Size(120, 32)
+        Me.Button14.Text = "ツリー表示Off"
+        Me.Button14.Name = "Button14"
+        '
+        'CheckBox5
+        '
+        Me.CheckBox5.Location = New System.Drawing.Point(8, 480)
+        Me.CheckBox5.Size = New System.Drawing.Size(20, 20)
+        Me.CheckBox5.Visible = False
+        Me.CheckBox5.Name = "CheckBox5"
+        '
+        'Timer1
+        '
+        Me.Timer1.Interval = 3000
+        '
+        'NotifyIcon1
+        '
+        Me.NotifyIcon1.ContextMenuStrip = Me.ContextMenuStrip1
+        ' 空白の仮アイコン (アイコン画像は同梱しない)
+        Me.NotifyIcon1.Icon = System.Drawing.Icon.FromHandle(New System.Drawing.Bitmap(16, 16).GetHicon())
+        Me.NotifyIcon1.Text = "PritaLix"
+        '
+        'ContextMenuStrip1
+        '
+        Me.ContextMenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ToolStripMenuItem1, Me.ToolStripMenuItem2})
+        Me.ContextMenuStrip1.Name = "ContextMenuStrip1"
+        Me.ToolStripMenuItem1.Name = "ToolStripMenuItem1"
+        Me.ToolStripMenuItem1.Text = "終了"
+        Me.ToolStripMenuItem2.Name = "ToolStripMenuItem2"
+        Me.ToolStripMenuItem2.Text = "表示"
+        '
+        'ContextMenuStrip2
+        '
+        Me.ContextMenuStrip2.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.閉じるToolStripMenuItem})
+        Me.ContextMenuStrip2.Name = "ContextMenuStrip2"
+        Me.閉じるToolStripMenuItem.Name = "閉じるToolStripMenuItem"
+        Me.閉じるToolStripMenuItem.Text = "閉じる"
+        '
+        'Form1
+        '
+        Me.ClientSize = New System.Drawing.Size(1148, 504)
+        Me.Controls.Add(Me.CheckBox5)
+        Me.Controls.Add(Me.Button14)
+        Me.Controls.Add(Me.Button12)
+        Me.Controls.Add(Me.TreeView1)
+        Me.Controls.Add(Me.Label10)
+        Me.Controls.Add(Me.Label9)
+        Me.Controls.Add(Me.TextBox7)
+        Me.Controls.Add(Me.TextBox6)
+        Me.Controls.Add(Me.ListView1)
+        Me.Controls.Add(Me.Button13)
+        Me.Controls.Add(Me.Button10)
+        Me.Controls.Add(Me.Button4)
+        Me.Controls.Add(Me.Button7)
+        Me.Controls.Add(Me.Button6)
+        Me.Controls.Add(Me.Button5)
+        Me.Controls.Add(Me.GroupBox2)
+        Me.Controls.Add(Me.GroupBox1)
+        Me.Controls.Add(Me.ComboBox1)
+        Me.Controls.Add(Me.Label6)
+        Me.Controls.Add(Me.TextBox9)
+        Me.Controls.Add(Me.Label5)
+        Me.Controls.Add(Me.CheckBox8)
+        Me.Controls.Add(Me.CheckBox7)
+        Me.Controls.Add(Me.CheckBox6)
+        Me.Controls.Add(Me.CheckBox2)
+        Me.Controls.Add(Me.CheckBox4)
+        Me.Controls.Add(Me.CheckBox3)
+        Me.Controls.Add(Me.CheckBox1)
+        Me.Controls.Add(Me.CheckBox9)
+        Me.Controls.Add(Me.Button15)
+        Me.Controls.Add(Me.TextBox4)
+        Me.Controls.Add(Me.Label4)
+        Me.Controls.Add(Me.TextBox3)
+        Me.Controls.Add(Me.Label3)
+        Me.Controls.Add(Me.Button2)
+        Me.Controls.Add(Me.TextBox2)
+        Me.Controls.Add(Me.Label2)
+        Me.Controls.Add(Me.Button3)
+        Me.Controls.Add(Me.dir)
+        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.TextBox1)
+        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.TabControl1)
+        Me.Name = "Form1"
+        Me.Text = "PritaLix"
+        Me.TabControl1.ResumeLayout(False)
+        Me.GroupBox1.ResumeLayout(False)
+        Me.GroupBox1.PerformLayout()
+        Me.GroupBox2.ResumeLayout(False)
+        Me.GroupBox2.PerformLayout()
+        Me.ContextMenuStrip1.ResumeLayout(False)
+        Me.ResumeLayout(False)
+        Me.PerformLayout()
 
-    Private Sub Button12_Click_1(sender As System.Object, e As System.EventArgs)
+    End Sub
+
+
+    Private Sub Button12_Click_1(sender As System.Object, e As System.EventArgs) Handles Button12.Click
         Try
             ' Passes the displayed path to the shell. Empty or missing paths throw, and this is
             ' ignored.
@@ -329,7 +958,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub TreeView1_AfterSelect(sender As System.Object, e As System.Windows.Forms.TreeViewEventArgs)
+    Private Sub TreeView1_AfterSelect(sender As System.Object, e As System.Windows.Forms.TreeViewEventArgs) Handles TreeView1.AfterSelect
         'フォルダーの表示パスをコピー
         Dim idx As Integer = TabControl1.SelectedIndex
         ' SelectedIndex is -1 when no tab is selected, and arrDirS cannot be indexed with it.
@@ -337,17 +966,16 @@ Partial Public Class Form1
             Dim str As String
             Dim n As Integer
             ' 表示パスを編集
-            n = e.Node.FullPath.IndexOf("<")
-            Dim k As Integer = e.Node.FullPath.IndexOf(">")
-            If n >= 0 And k > n Then
-                ' Removes the first "<n>" marker and the character right after ">". Mid is
-                ' 1-based, so k + 2 points just past that character. Example: "src<3>\sub" gives
-                ' n=3 and k=5, and the result is "src" + "\sub" = "src\sub". Any later markers
-                ' stay in the path.
-                str = Strings.Left(e.Node.FullPath, n) + Strings.Mid(e.Node.FullPath, k + 2)
-            Else
-                str = e.Node.FullPath
-            End If
+            str = e.Node.FullPath
+            n = str.IndexOf("<")
+            Dim k As Integer = str.IndexOf(">")
+            While n >= 0 And k > n
+                ' Removes each "<n>" marker. Mid is 1-based, so k + 2 points just past ">".
+                ' Example: "src<3>\sub<1>" gives n=3 and k=5, then "src\sub<1>", then "src\sub".
+                str = Strings.Left(str, n) + Strings.Mid(str, k + 2)
+                n = str.IndexOf("<")
+                k = str.IndexOf(">")
+            End While
 
             'textの後処理
             TextBox6.Text = arrDirS(idx) + str
@@ -360,7 +988,7 @@ Partial Public Class Form1
         Invoke(my_dlg_setNode, New Object() {tab})
     End Sub
 
-    Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
         If MessageBox.Show("階層TreeViewモードをOnにします(低速)。一旦終了します。よろしいですか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = vbYes Then
             ' The new mode is only saved here, and the form closes right after, so it takes effect
             ' on the next start.
@@ -373,7 +1001,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Button14_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button14_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button14.Click
         If MessageBox.Show("階層TreeViewモードをOffにします。一旦終了します。よろしいですか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = vbYes Then
             INITextIO.nTreeView = 0
 

@@ -714,7 +714,7 @@ Module common
         Dim i As Integer
         Dim buf As String
         For i = Len(str) To 1 Step -1
-            If Mid(str, i, 1) = "\" Then
+            If Mid(str, i, 1) = "\" Or Mid(str, i, 1) = "/" Then
                 buf = Left(str, i - 1)
                 Exit For
             End If
@@ -730,7 +730,7 @@ Module common
         errFlag = 0
         On Error GoTo err
 
-        FileOpen(fileno, path, OpenMode.Binary)
+        FileOpen(fileno, path, OpenMode.Input)
         If (errFlag <> 0) Then
             Return rc
         End If
@@ -1012,19 +1012,19 @@ LINE_END:
         Dim path2 As String
         Dim i As Integer
 
-        If ("\"c = Microsoft.VisualBasic.Right(path, 1)) Then
+        If ("\"c = Microsoft.VisualBasic.Right(path, 1)) Or ("/"c = Microsoft.VisualBasic.Right(path, 1)) Then
             path2 = Microsoft.VisualBasic.Left(path, Len(path) - 1)
         Else
             path2 = path
 
         End If
 
-        i = path2.LastIndexOf("\"c)
+        i = path2.LastIndexOfAny(New Char() {"\"c, "/"c})
 
         If (i < 0) Then
             rc = ""
         Else
-            rc = Mid(path2, i + 1).Replace("\", "")
+            rc = Mid(path2, i + 1).Replace("\", "").Replace("/", "")
         End If
 
         Return (rc)

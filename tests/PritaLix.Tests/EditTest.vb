@@ -1,0 +1,72 @@
+Public Class EditTest
+
+    Private Shared Function Lines() As String()
+        Return File.ReadAllLines(Path.Combine(Dir, "log.ini"))
+    End Function
+
+    ''' <summary>Job 2: a tab's edits are kept when the tab changes, and saved on closing.</summary>
+    <Fact>
+    Public Sub EditsOfATabAreSaved()
+        Setup({Job("A", "/tmp/a1", "/tmp/b1"), Job("B", "/tmp/a2", "/tmp/b2")}, tabs:=2)
+        Run(Sub(f)
+                f.TextBox1.Text = "/tmp/新しい元"
+                f.TextBox3.Text = "新しい名前"
+                f.CheckBox1.Checked = True
+                f.CheckBox3.Checked = True
+                f.TextBox9.Text = "jpg，/tmp"
+                Assert.Equal("新しい名前", f.TabControl1.TabPages(0).Text)
+                f.TabControl1.SelectedIndex = 1
+                Assert.Equal("/tmp/a2", f.TextBox1.Text)
+            End Sub)
+        Assert.Equal("/tmp/新しい元,/tmp/b1,1,0,0," & New String("0"c, 24) & ",0000000,1,0,新しい名前,1,0,0,jpg;/tmp;,0,0,0,0," & New String("0"c, 31) & ",0,", Lines()(0))
+        Assert.Equal(Job("B", "/tmp/a2", "/tmp/b2"), Lines()(1))
+    End Sub
+
+    ''' <summary>Job 3: a tab is added by double-clicking the strip and deleted with Button7;
+    ''' a tab with an empty folder box is not saved.</summary>
+    <Fact>
+    Public Sub TabsAreAddedAndDeleted()
+        Setup({Job("A", "/tmp/a1", "/tmp/b1")})
+        Run(Sub(f)
+                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.TabControl1, {EventArgs.Empty})
+                Assert.Equal(2, f.TabControl1.TabPages.Count)
+                Assert.Equal(1, f.TabControl1.SelectedIndex)
+                Assert.Equal("", f.TextBox1.Text)
+                f.TextBox1.Text = "/tmp/only-source"
+                f.TextBox3.Text = "片方だけ"
+                f.TabControl1.SelectedIndex = 0
+                f.TabControl1.SelectedIndex = 1
+                f.Button7.PerformClick()
+                Assert.Equal(1, f.TabControl1.TabPages.Count)
+                Assert.Equal("/tmp/a1", f.TextBox1.Text)
+                f.Button7.PerformClick()
+                Assert.Equal(1, f.TabControl1.TabPages.Count)
+            End Sub)
+        Assert.Equal({Job("A", "/tmp/a1", "/tmp/b1")}, Lines())
+    End Sub
+
+    ''' <summary>Job 11: the jobs ticked in Form2a move to the front and become the tabs.</summary>
+    <Fact>
+    Public Sub PickedJobsBecomeTheTabs()
+        Dim jobs = {Job("A", "/tmp/a1", "/tmp/b1"), Job("B", "/tmp/a2", "/tmp/b2"), Job("C", "/tmp/a3", "/tmp/b3")}
+        Setup(jobs)
+        Run(Sub(f)
+                Dim r = Answer(DialogResult.OK, Sub(dlg)
+                                                     Dim list = CType(dlg, PritaLix.Form2a).ListView1
+                                                     list.Items(2).Checked = True
+                                                     list.Items(0).Checked = True
+                                                 End Sub)
+                f.Button4.PerformClick()
+                Answered(r)
+                Assert.Equal({"A", "C"}, f.TabControl1.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray())
+                Assert.Equal(jobs, Lines())
+                f.TabControl1.SelectedIndex = 1
+                Assert.Equal("/tmp/a3", f.TextBox1.Text)
+                r = Answer(DialogResult.Cancel)
+                f.Button4.PerformClick()
+                Answered(r)
+                Assert.Equal(2, f.TabControl1.TabPages.Count)
+            End Sub)
+    End Sub
+
+End Class
