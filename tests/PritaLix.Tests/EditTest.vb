@@ -51,20 +51,16 @@ Public Class EditTest
         Dim jobs = {Job("A", "/tmp/a1", "/tmp/b1"), Job("B", "/tmp/a2", "/tmp/b2"), Job("C", "/tmp/a3", "/tmp/b3")}
         Setup(jobs)
         Run(Sub(f)
-                Dim r = Answer(DialogResult.OK, Sub(dlg)
-                                                     Dim list = CType(dlg, PritaLix.Form2a).ListView1
-                                                     list.Items(2).Checked = True
-                                                     list.Items(0).Checked = True
-                                                 End Sub)
-                f.Button4.PerformClick()
-                Answered(r)
+                Press(Sub() f.Button4.PerformClick(), DialogResult.OK, Sub(dlg)
+                                                                           Dim list = CType(dlg, PritaLix.Form2a).ListView1
+                                                                           list.Items(2).Checked = True
+                                                                           list.Items(0).Checked = True
+                                                                       End Sub)
                 Assert.Equal({"A", "C"}, f.TabControl1.TabPages.Cast(Of TabPage).Select(Function(p) p.Text).ToArray())
                 Assert.Equal(jobs, Lines())
                 f.TabControl1.SelectedIndex = 1
                 Assert.Equal("/tmp/a3", f.TextBox1.Text)
-                r = Answer(DialogResult.Cancel)
-                f.Button4.PerformClick()
-                Answered(r)
+                Press(Sub() f.Button4.PerformClick(), DialogResult.Cancel)
                 Assert.Equal(2, f.TabControl1.TabPages.Count)
             End Sub)
     End Sub

@@ -2,13 +2,11 @@ Public Class ScheduleTest
 
     ''' <summary>Ticks the check boxes of a Form5 / Form6 / Form7 grid, then presses OK.</summary>
     Private Shared Sub Pick(button As Button, ParamArray boxes As Integer())
-        Dim r = Answer(DialogResult.OK, Sub(dlg)
-                                             For Each i In boxes
-                                                 CType(CType(dlg, PritaLix.Form5).arrCheck(i), CheckBox).Checked = True
-                                             Next
-                                         End Sub)
-        button.PerformClick()
-        Answered(r)
+        Press(Sub() button.PerformClick(), DialogResult.OK, Sub(dlg)
+                                                                For Each i In boxes
+                                                                    CType(CType(dlg, PritaLix.Form5).arrCheck(i), CheckBox).Checked = True
+                                                                Next
+                                                            End Sub)
     End Sub
 
     Private Shared Function NextRun(d As Date, hour As Integer) As String
@@ -31,10 +29,7 @@ Public Class ScheduleTest
                 Assert.True(WaitFor(Function() File.Exists(Path.Combine(dst, "a.txt")), 20))
                 Assert.True(WaitFor(Function() f.Button5.Text.StartsWith("次回 "), 20))
                 Assert.False(f.TextBox1.Enabled)
-                Dim r = Answer(DialogResult.Yes)
-                f.Button5.PerformClick()
-                Answered(r)
-                Assert.Equal("タイマー中断しますか？", r.Text)
+                Assert.Equal("タイマー中断しますか？", Press(Sub() f.Button5.PerformClick(), DialogResult.Yes))
                 Assert.False(f.Timer1.Enabled)
                 Assert.Equal("コピー開始", f.Button5.Text)
                 Assert.True(f.TextBox1.Enabled)
@@ -50,10 +45,7 @@ Public Class ScheduleTest
                                New With {.Mode = 2, .Button = f.Button9, .Message = "日付を1つ以上設定してください。"}}
                     f.ComboBox1.SelectedIndex = c.Mode
                     Pick(c.Button, 3)
-                    Dim r = Answer(DialogResult.OK)
-                    Copy(f)
-                    Answered(r)
-                    Assert.Equal(c.Message, r.Text)
+                    Assert.Equal(c.Message, Press(Sub() Copy(f), DialogResult.OK))
                     Assert.False(f.Timer1.Enabled)
                 Next
             End Sub)
@@ -71,17 +63,13 @@ Public Class ScheduleTest
                 Copy(f)
                 Assert.True(WaitFor(Function() f.Button5.Text.StartsWith("次回"), 10))
                 Assert.Equal(NextRun(d, 5), f.Button5.Text)
-                Dim r = Answer(DialogResult.Yes)
-                f.Button5.PerformClick()
-                Answered(r)
+                Press(Sub() f.Button5.PerformClick(), DialogResult.Yes)
                 f.ComboBox1.SelectedIndex = 2
                 Pick(f.Button11, d.Day - 1)
                 Copy(f)
                 Assert.True(WaitFor(Function() f.Button5.Text.StartsWith("次回"), 10))
                 Assert.Equal(NextRun(d, 5), f.Button5.Text)
-                r = Answer(DialogResult.Yes)
-                f.Button5.PerformClick()
-                Answered(r)
+                Press(Sub() f.Button5.PerformClick(), DialogResult.Yes)
             End Sub)
     End Sub
 

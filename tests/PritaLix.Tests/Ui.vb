@@ -98,18 +98,14 @@ Public Module Ui
         Assert.True(WaitFor(Function() Not f.BackgroundWorker2.IsBusy))
     End Sub
 
-    ''' <summary>What a modal window said, once it was answered.</summary>
-    Public Class Reply
-        Public Text As String
-        Public ReadOnly Done As New ManualResetEvent(False)
-    End Class
-
     ''' <summary>
-    ''' Answers the next modal window (a message box or one of the program's dialogs) with result,
-    ''' after prepare has set it as the user would. Reply.Text is the message box's text.
+    ''' Does act, and answers the modal window it opens (a message box or one of the program's
+    ''' dialogs) with result, after prepare has set the window as the user would. Returns the
+    ''' message box's text, or the dialog's title.
     ''' </summary>
-    Public Function Answer(result As DialogResult, Optional prepare As Action(Of Form) = Nothing) As Reply
-        Dim r As New Reply
+    Public Function Press(act As Action, result As DialogResult, Optional prepare As Action(Of Form) = Nothing) As String
+        Dim text As String = Nothing
+        Dim done As New ManualResetEvent(False)
         Dim t As New Thread(
             Sub()
                 Dim limit As Date = Now.AddSeconds(60)
@@ -124,7 +120,7 @@ Public Module Ui
                     Dim dlg As Form = forms.FirstOrDefault(Function(x) x.Modal AndAlso x.Visible)
                     If dlg Is Nothing Then Continue While
                     Dim field = dlg.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                    r.Text = If(field Is Nothing, dlg.Text, CStr(field.GetValue(dlg)))
+                    text = If(field Is Nothing, dlg.Text, CStr(field.GetValue(dlg)))
                     dlg.Invoke(Sub()
                                    If prepare IsNot Nothing Then prepare(dlg)
                                    dlg.DialogResult = result
@@ -132,18 +128,24 @@ Public Module Ui
                     While Application.OpenForms.Cast(Of Form).Contains(dlg) And Now < limit
                         Thread.Sleep(20)
                     End While
-                    r.Done.Set()
+                    done.Set()
                     Exit Sub
                 End While
             End Sub)
         t.IsBackground = True
         t.Start()
-        Return r
+        act()
+        Assert.True(WaitFor(Function() done.WaitOne(0)), "no window to answer")
+        Return text
     End Function
 
-    ''' <summary>Waits, letting the window work, until reply's window was answered.</summary>
-    Public Sub Answered(r As Reply)
-        Assert.True(WaitFor(Function() r.Done.WaitOne(0)), "no window to answer")
-    End Sub
+    ''' <summary>A source folder of 3000 files, for a copy that runs long enough to be stopped.</summary>
+    Public Function ManyFiles() As String
+        Dim src = NewDir()
+        For i As Integer = 1 To 3000
+            File.WriteAllText(Path.Combine(src, i & ".txt"), "x")
+        Next
+        Return src
+    End Function
 
 End Module
