@@ -580,7 +580,7 @@ myError1:
     End Function
 
     ''' <summary>
-    ''' A path ending in "\" yields an empty string.
+    ''' A path ending in "\" or "/" yields an empty string.
     ''' </summary>
     Private Function getLastPath(lvl As Integer, sz As String) As String
         Dim strArray As String() = sz.Split("\"c, "/"c)

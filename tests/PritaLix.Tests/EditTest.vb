@@ -4,11 +4,21 @@ Public Class EditTest
         Return File.ReadAllLines(Path.Combine(Dir, "log.ini"))
     End Function
 
-    ''' <summary>Job 2: a tab's edits are kept when the tab changes, and saved on closing.</summary>
+    Private Shared Sub Drop(box As TextBox, item As String)
+        Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, {item}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
+        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {e})
+    End Sub
+
+    ''' <summary>Job 2: a tab's edits (a folder dropped on its box among them) are kept when the
+    ''' tab changes, and saved on closing.</summary>
     <Fact>
     Public Sub EditsOfATabAreSaved()
+        Dim dropped = NewDir("file.txt", "x")
         Setup({Job("A", "/tmp/a1", "/tmp/b1"), Job("B", "/tmp/a2", "/tmp/b2")}, tabs:=2)
         Run(Sub(f)
+                Drop(f.TextBox2, dropped)
+                Drop(f.TextBox2, Path.Combine(dropped, "file.txt"))
+                Assert.Equal(dropped, f.TextBox2.Text)
                 f.TextBox1.Text = "/tmp/新しい元"
                 f.TextBox3.Text = "新しい名前"
                 f.CheckBox1.Checked = True
@@ -18,7 +28,7 @@ Public Class EditTest
                 f.TabControl1.SelectedIndex = 1
                 Assert.Equal("/tmp/a2", f.TextBox1.Text)
             End Sub)
-        Assert.Equal("/tmp/新しい元,/tmp/b1,1,0,0," & New String("0"c, 24) & ",0000000,1,0,新しい名前,1,0,0,jpg;/tmp;,0,0,0,0," & New String("0"c, 31) & ",0,", Lines()(0))
+        Assert.Equal("/tmp/新しい元," & dropped & ",1,0,0," & New String("0"c, 24) & ",0000000,1,0,新しい名前,1,0,0,jpg;/tmp;,0,0,0,0," & New String("0"c, 31) & ",0,", Lines()(0))
         Assert.Equal(Job("B", "/tmp/a2", "/tmp/b2"), Lines()(1))
     End Sub
 
