@@ -71,6 +71,20 @@ Public Class CopyTest
         Assert.Contains("Path=" & dst & "/extra.txt", File.ReadAllText(Path.Combine(data, "Trash", "info", "extra.txt.trashinfo")))
     End Sub
 
+    ''' <summary>Job 4: with "ask first" set, a folder the source lacks is kept when the answer is No.</summary>
+    <Fact>
+    Public Sub AsksBeforeDeletingAFolder()
+        Dim src = NewDir("a.txt", "a")
+        Dim dst = NewDir("gone/b.txt", "b")
+        Setup({Job("A", src, dst)})
+        Run(Sub(f)
+                f.CheckBox2.Checked = True
+                f.CheckBox6.Checked = True
+                Assert.StartsWith("このフォルダを削除しますか？", Press(Sub() Copy(f), DialogResult.No))
+            End Sub)
+        Assert.Equal({"a.txt", "gone/b.txt"}, Names(dst))
+    End Sub
+
     ''' <summary>Job 4: a JPEG is shrunk to the long side set, keeping its time stamp.</summary>
     <Fact>
     Public Sub ShrinksJpegs()
@@ -111,6 +125,26 @@ Public Class CopyTest
         Assert.Equal({"2", "3"}, Directory.GetDirectories(gens).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x).ToArray())
         Assert.Equal({"a.txt"}, Names(Path.Combine(gens, "2")))
         Assert.Equal({"a.txt", "b.txt"}, Names(Path.Combine(gens, "3")))
+    End Sub
+
+    ''' <summary>Job 5, history mode: unchanged files move over from the previous generation.</summary>
+    <Fact>
+    Public Sub HistoryModeMovesUnchangedFiles()
+        Dim src = NewDir("same.txt", "s", "changed.txt", "1")
+        Dim dst = NewDir()
+        Setup({Job("A", src, dst)})
+        Run(Sub(f)
+                f.TextBox4.Text = "3"
+                f.CheckBox9.Checked = True
+                Copy(f)
+                File.WriteAllText(Path.Combine(src, "changed.txt"), "2")
+                File.SetLastWriteTime(Path.Combine(src, "changed.txt"), Now.AddMinutes(1))
+                Copy(f)
+            End Sub)
+        Dim gens = Path.Combine(dst, "_PritaLix履歴")
+        Assert.Equal({"changed.txt"}, Names(Path.Combine(gens, "1")))
+        Assert.Equal({"changed.txt", "same.txt"}, Names(Path.Combine(gens, "2")))
+        Assert.Equal("2", File.ReadAllText(Path.Combine(gens, "2", "changed.txt")))
     End Sub
 
     ''' <summary>Job 6: Button5 during a copy, answered Yes, stops it.</summary>
