@@ -6,7 +6,7 @@ Public Class EditTest
 
     Private Shared Sub Drop(box As TextBox, item As String)
         Dim e As New DragEventArgs(New DataObject(DataFormats.FileDrop, {item}), 0, 0, 0, DragDropEffects.Copy, DragDropEffects.Copy)
-        GetType(Control).GetMethod("OnDragDrop", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {e})
+        Raise(box, "OnDragDrop", e)
     End Sub
 
     ''' <summary>Job 2: a tab's edits (a folder dropped on its box among them) are kept when the
@@ -38,7 +38,7 @@ Public Class EditTest
     Public Sub TabsAreAddedAndDeleted()
         Setup({Job("A", "/tmp/a1", "/tmp/b1")})
         Run(Sub(f)
-                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.TabControl1, {EventArgs.Empty})
+                Raise(f.TabControl1, "OnDoubleClick", EventArgs.Empty)
                 Assert.Equal(2, f.TabControl1.TabPages.Count)
                 Assert.Equal(1, f.TabControl1.SelectedIndex)
                 Assert.Equal("", f.TextBox1.Text)

@@ -139,6 +139,12 @@ Public Module Ui
         Return text
     End Function
 
+    ''' <summary>Raises a control's event as the window system would, for what has no
+    ''' PerformClick: a double-click on the tab strip, a drop onto a box.</summary>
+    Public Sub Raise(c As Control, onEvent As String, e As EventArgs)
+        GetType(Control).GetMethod(onEvent, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, {e})
+    End Sub
+
     ''' <summary>A source folder of 3000 files, for a copy that runs long enough to be stopped.</summary>
     Public Function ManyFiles() As String
         Dim src = NewDir()

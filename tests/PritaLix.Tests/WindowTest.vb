@@ -87,7 +87,7 @@ Public Class WindowTest
                 Assert.False(f.IsDisposed)
                 Press(Sub() f.Button5.PerformClick(), DialogResult.Yes)
                 Assert.True(WaitFor(Function() Not f.BackgroundWorker2.IsBusy))
-                GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f.TabControl1, {EventArgs.Empty})
+                Raise(f.TabControl1, "OnDoubleClick", EventArgs.Empty)
                 f.TextBox1.Text = "/tmp/a4"
                 f.TextBox2.Text = "/tmp/b4"
                 f.TextBox3.Text = "D"
