@@ -821,6 +821,8 @@ Partial Public Class Form1
          System.Windows.Forms.MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = DialogResult.Yes Then
 
             'アプリケーションの終了
+            ' Under Mono, the application does not end while the tray icon is still shown.
+            NotifyIcon1.Visible = False
             Me.Close()
         End If
     End Sub

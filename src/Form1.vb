@@ -422,7 +422,7 @@ Partial Public Class Form1
         Me.TabControl1.Controls.Add(Me.TabPage1)
         Me.TabControl1.Controls.Add(Me.TabPage2)
         Me.TabControl1.Location = New System.Drawing.Point(8, 8)
-        Me.TabControl1.Size = New System.Drawing.Size(824, 26)
+        Me.TabControl1.Size = New System.Drawing.Size(824, 30)
         Me.TabControl1.Name = "TabControl1"
         '
         'TabPage1
