@@ -172,6 +172,9 @@ Partial Public Class Form1
             nVError(i) = 0
 
             Me.Invoke(my_dlg_TextBox6_Text, "")
+            ' 中断したタブに前回の結果を残さない
+            szMSG(i) = ""
+            Me.Invoke(my_dlg_TextBox7_Text, "")
 
             Dim start_y As Integer
 
@@ -233,6 +236,9 @@ Partial Public Class Form1
                                     Rename(O2, N2)
                                 Catch ex As Exception
                                     Call myPrintLine(1, "  ※ " + sz_from + "履歴用フォルダの作成に失敗しました。 このフォルダのコピーを中断しました。")
+                                    nCopyError(idxTarget) += 1
+                                    FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
+                                    Continue For
                                 End Try
 
 
@@ -286,7 +292,10 @@ Partial Public Class Form1
                         sz_log = sz_from
 
                     Catch ex As Exception
-
+                        Call myPrintLine(1, "  ※ " + sz_from + "履歴用フォルダの作成に失敗しました。 このフォルダのコピーを中断しました。")
+                        nCopyError(idxTarget) += 1
+                        FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
+                        Continue For
                     End Try
 
                 End If
@@ -335,7 +344,10 @@ Partial Public Class Form1
 
 
                         Catch ex As Exception
-
+                            Call myPrintLine(1, "  ※ " + sz_from + "履歴用フォルダ無し。 戻せないのでを中断しました。")
+                            nCopyError(idxTarget) += 1
+                            FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
+                            Continue For
                         End Try
 
                     End If
@@ -384,6 +396,7 @@ Partial Public Class Form1
             Catch ex As Exception
                 Cmn_GetDate(d_end)
                 rc = -1
+                FileClose(2, 1) ' このタブのログを閉じてから次のタブへ
             End Try
 
             Me.Invoke(my_dlg_TextBox6_Text, "")

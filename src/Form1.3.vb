@@ -170,8 +170,8 @@ Partial Public Class Form1
             myPrintLine(1, "  削除 " & frompath)
         Catch ex As Exception
             ' Fallback when DirectoryInfo.Delete fails: cmd's rd with the \\?\ prefix, which skips
-            ' path normalisation and allows paths longer than MAX_PATH. The rd result is not
-            ' checked, so reaching Exit Try makes the call return True.
+            ' path normalisation and allows paths longer than MAX_PATH. A folder still there after
+            ' rd counts as a failure.
             Try
                 Dim myProcess As System.Diagnostics.Process
                 myProcess = New System.Diagnostics.Process()
@@ -196,6 +196,9 @@ Partial Public Class Form1
                 myProcess.WaitForExit()
                 myProcess.Close()
                 Console.ReadLine()
+                If Directory.Exists(frompath) Then
+                    Throw New IOException(frompath)
+                End If
 
                 Exit Try
 

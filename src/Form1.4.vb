@@ -208,6 +208,10 @@ Partial Public Class Form1
                     MSG1 = Ufrom & "\" & MSG4
                     If fMove = 2 Then
                         System.IO.File.Move(Urmode & "\" & MSG4, Uto & "\" & MSG4)
+                        If bVerror Then
+                            myPrintLine(1, "  ※ " & MSG4 & "のコピーに失敗しました。 ")
+                            nCopyError(idxTarget) += 1
+                        End If
                     Else
                         ' Overwrites the destination. If that fails, the ReadOnly bit is toggled
                         ' with Xor, which clears it when a read-only file blocked the copy, and
@@ -528,7 +532,7 @@ Partial Public Class Form1
 
                             ' DeleteAllFolders is tried at most twice, with wait = 1 and then wait
                             ' = 0, with a 299 ms pause between. After the second failure the
-                            ' folder is logged and counted in nDeleteError.
+                            ' folder is logged and counted in nDeleteError, not in ndeldirs.
                             wait = 1
                             Invoke(my_dlg_TextBox7_Text, "コピー数 " & Format(ncopyall(idxTarget), "0") & " 削除中 " & deInfo.Name)
                             While True
@@ -538,7 +542,7 @@ Partial Public Class Form1
                                     If wait < 0 Then
                                         nDeleteError(idxTarget) += 1
                                         myPrintLine(1, "  ※ " & di & "フォルダを削除出来ませんでした。")
-                                        Exit While
+                                        Continue For ' 削除出来なかったフォルダは数えない
                                     End If
                                     Sleep(299)
 

@@ -1020,9 +1020,7 @@ Partial Public Class Form1
 
         '読み取り属性があればFalseにする
         If (dirInfo.Attributes And System.IO.FileAttributes.ReadOnly) = System.IO.FileAttributes.ReadOnly Then
-            ' Setting Normal replaces every attribute, not only ReadOnly, so Hidden, System and
-            ' Archive are cleared too.
-            dirInfo.Attributes = System.IO.FileAttributes.Normal
+            dirInfo.Attributes = dirInfo.Attributes And Not System.IO.FileAttributes.ReadOnly
         End If
 
         '該当フォルダー内のファイルの読み取り属性を解除する
@@ -1030,7 +1028,7 @@ Partial Public Class Form1
         For Each fi In dirInfo.GetFiles()
             '読み取り属性があればFalseにする
             If (fi.Attributes And System.IO.FileAttributes.ReadOnly) = System.IO.FileAttributes.ReadOnly Then
-                fi.Attributes = System.IO.FileAttributes.Normal
+                fi.Attributes = fi.Attributes And Not System.IO.FileAttributes.ReadOnly
             End If
         Next
 

@@ -450,8 +450,8 @@ noFile:
         End If
         Dim szFName As String = My.Application.Info.DirectoryPath + szLogName
         Dim ercode As Integer = 0
-        ' Any error sets ercode and resumes at the next statement; only the check after FileOpen
-        ' acts on it.
+        ' Any error sets ercode and resumes at the next statement; the checks after FileOpen and
+        ' FileClose act on it.
         On Error GoTo err0
         ' Output mode replaces the whole file, so every job must be in the arrays before calling.
         FileOpen(1, szFName, OpenMode.Output)
@@ -485,15 +485,16 @@ noFile:
                 '2016/3/24
                 'フォルダもこれでOK
 
+                ' A source, target or name holding a comma is quoted, which cmn_GetStringCSV strips.
                 szBuf = _
-                  stProject(i).szFrom + "," + stProject(i).szTo + "," + stProject(i).fOverwriteNewDate.ToString() + "," + _
+                  csvField(stProject(i).szFrom) + "," + csvField(stProject(i).szTo) + "," + stProject(i).fOverwriteNewDate.ToString() + "," + _
               stProject(i).fUnmackDelete.ToString() + "," + _
              stProject(i).fLoopType.ToString() + "," + _
               stProject(i).fLoopTime + "," + _
             stProject(i).fLoopWeek + "," + _
               stProject(i).fTimeStump.ToString() + "," + _
               stProject(i).fGo.ToString + "," + _
-              stProject(i).name + "," + _
+              csvField(stProject(i).name) + "," + _
         stProject(i).nrireki.ToString() + "," + stProject(i).fVerify.ToString() + "," + "0," + strArr + "," + stProject(i).fAskDel.ToString() + "," + stProject(i).bRecycle.ToString() + "," + stProject(i).zip.ToString() + "," + stProject(i).jpeg.ToString() + "," + stProject(i).fLoopDay + "," + stProject(i).rmode.ToString() + ","
 
                 PrintLine(1, szBuf)
@@ -503,6 +504,9 @@ noFile:
         Next i
 
         FileClose(1)
+        If ercode <> 0 Then
+            Exit Function
+        End If
 
         INITextIO_Write = True
         Exit Function
@@ -510,6 +514,13 @@ noFile:
 err0:
         ercode = 1
         Resume Next
+    End Function
+
+    Private Function csvField(ByVal str As String) As String
+        If InStr(str, ",") > 0 Then
+            Return """" + str + """"
+        End If
+        Return str
     End Function
 
 
@@ -683,6 +694,9 @@ noFile:
         PrintLine(1, "Treeview=" + nTreeView.ToString())
 
         FileClose(1)
+        If ercode <> 0 Then
+            Exit Function
+        End If
 
         INITextIO_EnvWrite = True
         Exit Function

@@ -105,7 +105,8 @@ Module common
                 End If
             End If
         Next
-        Return (True)
+        ' 数字の無い "-"、"."、"" は数値ではない
+        Return (IsNumeric(str))
 
     End Function
 
@@ -130,7 +131,7 @@ Module common
         Return (rc)
 
     End Function
-    Public Function Com_CutSpace(ByVal buf As String, ByVal str As String) As Integer
+    Public Function Com_CutSpace(ByRef buf As String, ByVal str As String) As Integer
         Dim i As Integer
         buf = ""
         For i = 1 To Len(str)
@@ -138,6 +139,7 @@ Module common
                 buf = buf & Mid(str, i, 1)
             End If
         Next
+        Return (Len(buf))
 
     End Function
 
@@ -149,14 +151,18 @@ Module common
         Dim cnt As Integer
         cnt = 0
         buf = ""
-        For I = 1 To l
+        For I = 1 To Math.Min(l, Len(str))
             c = AscW(Mid(str, I, 1))
-            buf = buf & Mid(str, I, 1)
             If (c >= 0 And c <= 255) Then
                 cnt = cnt + 1
             Else
                 cnt = cnt + 2
             End If
+            ' 2バイト文字が幅をはみ出すなら入れない
+            If cnt > l Then
+                Exit For
+            End If
+            buf = buf & Mid(str, I, 1)
             If l = cnt Then
                 Exit For
             End If
@@ -786,7 +792,8 @@ err:
 
             End If
             If i = 10 And CR_FLG Then
-                Return (rc)
+                ' 空行は 0 文字の行 (-1 はファイルの終わり)
+                Return (cnt)
             End If
             If i = 13 Then
                 CR_FLG = True
@@ -965,13 +972,21 @@ LINE_END:
         Dim plain(1024) As Byte
         Dim bytesRead As Integer
 
-        Do
-            bytesRead = cryptoOutput.Read(plain, 0, plain.Length)
+        Try
+            Do
+                bytesRead = cryptoOutput.Read(plain, 0, plain.Length)
 
-            If bytesRead > 0 Then
-                fsout.Write(plain, 0, bytesRead)
-            End If
-        Loop While bytesRead > 0
+                If bytesRead > 0 Then
+                    fsout.Write(plain, 0, bytesRead)
+                End If
+            Loop While bytesRead > 0
+        Catch
+            ' 鍵違いなどで復号できなければ、ファイルを閉じて途中までの出力を消す
+            fsin.Close()
+            fsout.Close()
+            File.Delete(outfile)
+            Throw
+        End Try
 
         cryptoOutput.Close()
         fsin.Close()

@@ -107,11 +107,13 @@ Public Class CopyTest
         Assert.Contains("【圧縮】p.jpg", TodaysLog())
     End Sub
 
-    ''' <summary>Job 5: with a history count of 2, the oldest generation is reused by the third copy.</summary>
+    ''' <summary>Job 5: with a history count of 2, the oldest generation is reused by the third copy;
+    ''' where no generation folder can be made, nothing is copied.</summary>
     <Fact>
     Public Sub RotatesHistoryGenerations()
         Dim src = NewDir("a.txt", "a")
         Dim dst = NewDir()
+        Dim blocked = NewDir("_PritaLix履歴", "a file")
         Setup({Job("A", src, dst)})
         Run(Sub(f)
                 f.TextBox4.Text = "2"
@@ -120,11 +122,16 @@ Public Class CopyTest
                 File.WriteAllText(Path.Combine(src, "b.txt"), "b")
                 Copy(f)
                 Assert.StartsWith("☆OK", f.TextBox7.Text)
+                f.TextBox2.Text = blocked
+                Copy(f)
+                Assert.DoesNotContain("☆OK", f.TextBox7.Text)
             End Sub)
         Dim gens = Path.Combine(dst, "_PritaLix履歴")
         Assert.Equal({"2", "3"}, Directory.GetDirectories(gens).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x).ToArray())
         Assert.Equal({"a.txt"}, Names(Path.Combine(gens, "2")))
         Assert.Equal({"a.txt", "b.txt"}, Names(Path.Combine(gens, "3")))
+        Assert.Equal({"_PritaLix履歴"}, Names(blocked))
+        Assert.Contains("履歴用フォルダの作成に失敗しました", TodaysLog())
     End Sub
 
     ''' <summary>Job 5, history mode: unchanged files move over from the previous generation.</summary>
