@@ -85,7 +85,7 @@ Partial Public Class Form1
         End If
 
         ' エラー防止フォルダが存在しない場合コール元で既に作成している
-        Invoke(my_dlg_TextBox11_Add, tab, getLastPath(nLevel, Ufrom), Ufrom)
+        Invoke(my_dlg_TreeView1_Add, tab, getLastPath(nLevel, Ufrom), Ufrom)
 
         ' Both handlers only set bVerror and Resume Next, so a failing I/O call does not throw. It
         ' leaves its target unassigned, and the code goes on. Reset bVerror before each call and
@@ -401,7 +401,7 @@ Partial Public Class Form1
         Next
         If nCopy > 0 Then
             ' コピー数を画面表示する
-            Invoke(my_dlg_TextBox11_update, nCopy)
+            Invoke(my_dlg_TreeView1_SetCount, nCopy)
             myPrintLine(1, "  " & nCopy.ToString & "個のファイルをコピー")
             myPrintLine(1, "  ")
         End If

@@ -362,7 +362,7 @@ Partial Public Class Form1
 
                     szFrom = sz_to '来歴先
                     szTo = sz_log
-                    Me.Invoke(my_dlg_TextBox11_Clear, i, sz_to)
+                    Me.Invoke(my_dlg_TreeView1_Clear, i, sz_to)
 
                     ' Restore passes 0 as the last argument, where copying passes the tab's jpeg
                     ' setting.
@@ -378,7 +378,7 @@ Partial Public Class Form1
                     szFrom = stProject2(i).szFrom
                     szTo = sz_log
 
-                    Me.Invoke(my_dlg_TextBox11_Clear, i, stProject2(i).szFrom)
+                    Me.Invoke(my_dlg_TreeView1_Clear, i, stProject2(i).szFrom)
 
                     rc = CopyFolderFile(i, nDir, stProject2(i).szFrom, sz_log, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmackDelete, _
                                         stProject2(i).fAskDel, _

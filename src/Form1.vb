@@ -47,9 +47,9 @@ Partial Public Class Form1
     Delegate Function pt_dlg_TextBox5a_Text() As String
     Delegate Function pt_dlg_TextBox8a_Text() As String
     Delegate Function pt_dlg_TextBox10a_Text() As String
-    Delegate Sub pt_dlg_TextBox11_Add(ByVal tab As Integer, ByVal sz As String, ByVal full As String)
-    Delegate Sub pt_dlg_TextBox11_update(ByVal c As Integer)
-    Delegate Sub pt_dlg_TextBox11_Clear(ByVal tab As Integer, ByVal sdir As String)
+    Delegate Sub pt_dlg_TreeView1_Add(ByVal tab As Integer, ByVal sz As String, ByVal full As String)
+    Delegate Sub pt_dlg_TreeView1_SetCount(ByVal c As Integer)
+    Delegate Sub pt_dlg_TreeView1_Clear(ByVal tab As Integer, ByVal sdir As String)
     Delegate Sub pt_dlg_setNode(ByVal tab As Integer)
     Dim my_dlg_Button5 As New pt_dlg_Button5(AddressOf _dlg_Button5)
     Dim my_dlg_Button6_Enabled As New pt_dlg_Button6_Enabled(AddressOf _dlg_Button6_Enabled)
@@ -66,14 +66,13 @@ Partial Public Class Form1
     Dim my_dlg_Timer1_Enabled As New pt_dlg_Timer1_Enabled(AddressOf _dlg_Timer1_Enabled)
 
     Dim my_dlg_CheckBox8_Checked As New pt_dlg_CheckBox8_Checked(AddressOf _dlg_CheckBox8_Checked)
-    Dim my_dlg_RadioButton1_SelectedIndex As New pt_dlg_ComboBox1_SelectedIndex(AddressOf _dlg_ComboBox1_SelectedIndex)
     Dim my_dlg_TextBox5a_Text As New pt_dlg_TextBox5a_Text(AddressOf _dlg_TextBox5a_Text)
     Dim my_dlg_TextBox8a_Text As New pt_dlg_TextBox8a_Text(AddressOf _dlg_TextBox8a_Text)
     Dim my_dlg_TextBox10a_Text As New pt_dlg_TextBox10a_Text(AddressOf _dlg_TextBox10a_Text)
 
-    Dim my_dlg_TextBox11_Add As New pt_dlg_TextBox11_Add(AddressOf _dlg_TextBox11_Add)
-    Dim my_dlg_TextBox11_update As New pt_dlg_TextBox11_update(AddressOf _dlg_TextBox11_update)
-    Dim my_dlg_TextBox11_Clear As New pt_dlg_TextBox11_Clear(AddressOf _dlg_TextBox11_Clear)
+    Dim my_dlg_TreeView1_Add As New pt_dlg_TreeView1_Add(AddressOf _dlg_TreeView1_Add)
+    Dim my_dlg_TreeView1_SetCount As New pt_dlg_TreeView1_SetCount(AddressOf _dlg_TreeView1_SetCount)
+    Dim my_dlg_TreeView1_Clear As New pt_dlg_TreeView1_Clear(AddressOf _dlg_TreeView1_Clear)
     Dim my_dlg_setNode As New pt_dlg_setNode(AddressOf _dlg_setNode)
 
     Dim nDeleteError(10000) As Integer
@@ -275,7 +274,7 @@ Partial Public Class Form1
     ''' arrDirNodeLevel(nLevel) keeps the latest node at each depth, so nodes must arrive parent
     ''' first, and depth must stay within 0..512.
     ''' </summary>
-    Public Sub _dlg_TextBox11_Add(ByVal tab As Integer, ByVal sz As String, ByVal full As String)
+    Public Sub _dlg_TreeView1_Add(ByVal tab As Integer, ByVal sz As String, ByVal full As String)
         If INITextIO.nTreeView <> 0 Then
             Dim node As New TreeNode()
             node.Text = sz
@@ -307,7 +306,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Public Sub _dlg_TextBox11_update(ByVal c As Integer)
+    Public Sub _dlg_TreeView1_SetCount(ByVal c As Integer)
         If INITextIO.nTreeView <> 0 AndAlso c > 0 Then
             ' Adds the count as a "<n>" marker to the node added last, and only when the count is
             ' above zero. TreeView1_AfterSelect removes this marker again before it builds a path.
@@ -320,7 +319,7 @@ Partial Public Class Form1
     ''' Called before a new scan. It resets the depth and sets both path slots of the tab to the
     ''' scanned folder, so old nodes and prefixes do not mix with the new tree.
     ''' </summary>
-    Public Sub _dlg_TextBox11_Clear(ByVal tab As Integer, ByVal sdir As String)
+    Public Sub _dlg_TreeView1_Clear(ByVal tab As Integer, ByVal sdir As String)
         If INITextIO.nTreeView <> 0 Then
             nLevel = 0
             arrRoot(tab) = sdir
