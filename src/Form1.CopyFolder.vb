@@ -12,7 +12,7 @@ Partial Public Class Form1
     ''' when the user stops it, and -1 when a folder listing fails. A folder that cannot be created
     ''' or read is logged, counted in nCopyError and returns 0, so its sibling folders still run.
     ''' </summary>
-    Private Function CopyFolderFile(ByVal tab As Integer, ByVal dir As Integer, ByVal frompath As String, ByVal topath As String, ByVal foverupdate As Boolean, ByVal fdelete As Integer, ByVal fdelask As Integer, ByVal frecycle As Integer, ByVal rmode As Integer, ByVal rmodePath As String, ByVal ftimestump As Boolean, ByVal fverify As Integer, ByVal arrExt As ArrayList, ByVal arrExtXor As ArrayList, ByVal zip As Integer, ByVal jpeg As Integer) As Integer
+    Private Function CopyFolderFile(ByVal tab As Integer, ByVal dir As Integer, ByVal frompath As String, ByVal topath As String, ByVal foverupdate As Boolean, ByVal fdelete As Integer, ByVal fdelask As Integer, ByVal frecycle As Integer, ByVal rmode As Integer, ByVal rmodePath As String, ByVal ftimestamp As Boolean, ByVal fverify As Integer, ByVal arrExt As ArrayList, ByVal arrExtXor As ArrayList, ByVal zip As Integer, ByVal jpeg As Integer) As Integer
 
         ' *********************************
         ' *** / 下の階層へ再帰処理体
@@ -31,7 +31,7 @@ Partial Public Class Form1
         ' 　　：Integer  frecycle : ごみ箱使用
         ' 　　：Integer rmode  　 : 戻しコピーの判断無視 0:通常 1:履歴参照
         ' 　　：String  rmodePath 　 : 戻しコピーの基点フォルダパス
-        ' 　　：Boolean  ftimestump : タイムスタンプ残し
+        ' 　　：Boolean  ftimestamp : タイムスタンプ残し
         ' 　　：Integer  fverify : コピー時のベリファイ
         ' 　　：ArrayList arrExt : 対象拡張子
         ' 　　：ArrayList arrExtXor : 逆方向指定の拡張子
@@ -105,7 +105,7 @@ Partial Public Class Form1
 
         On Error GoTo L3:
         Dim nCopy As Integer = 0
-        Dim nDlete As Integer = 0
+        Dim nDelete As Integer = 0
         Dim nCopyD As Integer = 0
         bVerror = False
         ' 対象フォルダに存在するファイルの一覧を取り出す
@@ -131,11 +131,11 @@ Partial Public Class Form1
         ' before the question appears.
         For Each fl In files
             ' 中断ボタン？
-            If bWaitig Then
+            If bWaiting Then
                 If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
                     factivate = False
                 End If
-                bWaitig = False
+                bWaiting = False
             End If
 
             ' 中断が指示されている？
@@ -236,7 +236,7 @@ Partial Public Class Form1
 
                         If fverify = 1 Then
                             Invoke(my_dlg_TextBox7_Text, "コピー数 " & Format(ncopyall(idxTarget), "0") & " " & MSG4 & " V")
-                            If checkVrify(MSG1, Uto & "\" & MSG4) = False Then
+                            If checkVerify(MSG1, Uto & "\" & MSG4) = False Then
                                 nVError(idxTarget) += 1
                                 bVerror = True
                             End If
@@ -284,8 +284,8 @@ Partial Public Class Form1
                             If datecmp(stFrom, stTo) = 0 Then
                                 nCopyD += 1
                                 bTarget = False
-                            ElseIf ftimestump Then
-                                ' With ftimestump, a difference that Cmn_GetPastTimeSecond reports
+                            ElseIf ftimestamp Then
+                                ' With ftimestamp, a difference that Cmn_GetPastTimeSecond reports
                                 ' as 3 or less also counts as unchanged. Such a file is skipped
                                 ' and logged at level 2 under the folder heading.
                                 Select Case Cmn_GetPastTimeSecond(stFrom, stTo)
@@ -307,7 +307,7 @@ Partial Public Class Form1
                             If datecmp(stFrom, stTo) <= 0 Then
                                 nCopyD += 1
                                 bTarget = False
-                            ElseIf ftimestump Then
+                            ElseIf ftimestamp Then
                                 Select Case Cmn_GetPastTimeSecond(stFrom, stTo)
                                     Case Is <= 3
                                         nCopyD += 1
@@ -370,7 +370,7 @@ Partial Public Class Form1
                             Invoke(my_dlg_TextBox7_Text, "コピー数 " & Format(ncopyall(idxTarget), "0") & " " & MSG4 & " V")
                             ' MSG1 may point to the shrunk file, so verification compares the
                             ' destination with the file actually copied, not with the original.
-                            If checkVrify(MSG1, Uto & "\" & MSG4) = False Then
+                            If checkVerify(MSG1, Uto & "\" & MSG4) = False Then
                                 nVError(idxTarget) += 1
                                 bVerror = True
                             End If
@@ -465,7 +465,7 @@ Partial Public Class Form1
                                 myPrintLine(1, "  ※ " & files1(i) & "の削除に失敗しました。 ")
                                 nDeleteError(idxTarget) += 1
                             Else
-                                nDlete += 1
+                                nDelete += 1
                                 ndeleteall(idxTarget) += 1
                                 myPrintLine(1, "  削除 " & files1(i))
                             End If
@@ -492,11 +492,11 @@ Partial Public Class Form1
                     Dim wait As Integer
                     For Each di In ddirs
                         ' 中断ボタン？
-                        If bWaitig Then
+                        If bWaiting Then
                             If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
                                 factivate = False
                             End If
-                            bWaitig = False
+                            bWaiting = False
                         End If
 
                         ' 中断が指示されている？
@@ -578,11 +578,11 @@ Partial Public Class Form1
             End If
 
             ' 中断ボタン？
-            If bWaitig Then
+            If bWaiting Then
                 If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = Windows.Forms.DialogResult.Yes Then
                     factivate = False
                 End If
-                bWaitig = False
+                bWaiting = False
             End If
 
             ' 中断が指示されている？
@@ -607,7 +607,7 @@ Partial Public Class Form1
             ' nLevel is the depth passed to getLastPath for the folder display. It must be back at
             ' the caller's value after each call.
             nLevel += 1
-            Dim r = CopyFolderFile(tab, nDir, subDir, MSG2, foverupdate, fdelete, fdelask, frecycle, rmode, MSG4, ftimestump, fverify, arrExt, arrExtXor, zip, jpeg)
+            Dim r = CopyFolderFile(tab, nDir, subDir, MSG2, foverupdate, fdelete, fdelask, frecycle, rmode, MSG4, ftimestamp, fverify, arrExt, arrExtXor, zip, jpeg)
             nLevel -= 1
             ' Any non-zero result (-999 or -1) skips the remaining subfolders and is passed up
             ' unchanged. A stop or listing failure at any depth therefore ends the whole run.
@@ -632,11 +632,11 @@ L3:
     ' コピー実行
     Private Sub ControlCopy(ByVal bt As Boolean)
         bTimer = bt
-        ' While a run is active, the button only sets bWaitig. The copy loop picks that up and
+        ' While a run is active, the button only sets bWaiting. The copy loop picks that up and
         ' asks the user whether to stop.
         If factivate Then
-            If bWaitig = False Then
-                bWaitig = True
+            If bWaiting = False Then
+                bWaiting = True
             End If
         Else
             ' Only a manual press (bt False) with the timer running offers to cancel the timer. A
@@ -680,7 +680,7 @@ L3:
         Else
             CheckBox1.Checked = False
         End If
-        If INITextIO.stProject2(idx).fUnmackDelete = 1 Then
+        If INITextIO.stProject2(idx).fUnmatchDelete = 1 Then
             CheckBox2.Checked = True
         Else
             CheckBox2.Checked = False
@@ -695,7 +695,7 @@ L3:
         Else
             CheckBox7.Checked = False
         End If
-        If INITextIO.stProject2(idx).fTimeStump = 1 Then
+        If INITextIO.stProject2(idx).fTimeStamp = 1 Then
             CheckBox3.Checked = True
         Else
             CheckBox3.Checked = False
@@ -849,21 +849,21 @@ L3:
 
     ' タブコントロールのダブルクリックイベントで新規タブの追加を行う   
     Private Sub TabControl1_DoubleClick(sender As Object, e As System.EventArgs) Handles TabControl1.DoubleClick
-        Dim nZeneCnt As Integer = TabControl1.TabPages.Count 'タブの個数を取得
+        Dim nTabCount As Integer = TabControl1.TabPages.Count 'タブの個数を取得
 
         ' A tab is added only when 1 to TabControlMax - 1 tabs exist. The new tab's index equals
         ' the old count, so stProject2 must have an entry at that index.
-        If (nZeneCnt > 0) AndAlso (nZeneCnt < mydata.TabControlMax) Then
+        If (nTabCount > 0) AndAlso (nTabCount < mydata.TabControlMax) Then
 
             'タブを表示する
             Dim page As New TabPage 'インスタンスを生成
             ' A new tab gets the title "無題" only when its stored name is empty. Otherwise the
             ' title starts out blank.
-            If INITextIO.stProject2(nZeneCnt).name = "" Then
+            If INITextIO.stProject2(nTabCount).name = "" Then
                 page.Text = "無題"
             End If
             TabControl1.Controls.Add(page) 'タブコントロールに追加
-            TabControl1.SelectedIndex = nZeneCnt '追加したタブにフォーカス
+            TabControl1.SelectedIndex = nTabCount '追加したタブにフォーカス
             TextBox1.Text = ""
             TextBox2.Text = ""
             TextBox3.Text = ""

@@ -355,8 +355,8 @@ Partial Public Class Form1
                 If bCompare Then
                     szFrom = stProject2(i).szFrom
                     szTo = sz_to
-                    rc = CopyFolderFileVF(stProject2(i).szFrom, sz_to, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmackDelete, _
-                                        stProject2(i).fAskDel, stProject2(i).bRecycle, stProject2(i).fTimeStump <> 0, stProject2(i).fVerify, _
+                    rc = CopyFolderFileVF(stProject2(i).szFrom, sz_to, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmatchDelete, _
+                                        stProject2(i).fAskDel, stProject2(i).bRecycle, stProject2(i).fTimeStamp <> 0, stProject2(i).fVerify, _
                                         stProject2(i).arrTarget, stProject2(i).arrTargetXor)
                 ElseIf nDir = 1 Then '戻し
 
@@ -366,12 +366,12 @@ Partial Public Class Form1
 
                     ' Restore passes 0 as the last argument, where copying passes the tab's jpeg
                     ' setting.
-                    rc = CopyFolderFile(i, nDir, sz_to, sz_log, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmackDelete, _
+                    rc = CopyFolderFile(i, nDir, sz_to, sz_log, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmatchDelete, _
                                         stProject2(i).fAskDel, _
                                         stProject2(i).bRecycle, _
                                         stProject2(i).rmode, _
                                         rdir, _
-                                        stProject2(i).fTimeStump <> 0, stProject2(i).fVerify, _
+                                        stProject2(i).fTimeStamp <> 0, stProject2(i).fVerify, _
                                         stProject2(i).arrTarget, stProject2(i).arrTargetXor, 0, 0)
                 Else
 
@@ -380,12 +380,12 @@ Partial Public Class Form1
 
                     Me.Invoke(my_dlg_TreeView1_Clear, i, stProject2(i).szFrom)
 
-                    rc = CopyFolderFile(i, nDir, stProject2(i).szFrom, sz_log, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmackDelete, _
+                    rc = CopyFolderFile(i, nDir, stProject2(i).szFrom, sz_log, stProject2(i).fOverwriteNewDate <> 0, stProject2(i).fUnmatchDelete, _
                                         stProject2(i).fAskDel, _
                                         stProject2(i).bRecycle, _
                                         stProject2(i).rmode, _
                                         rdir, _
-                                        stProject2(i).fTimeStump <> 0, stProject2(i).fVerify, _
+                                        stProject2(i).fTimeStamp <> 0, stProject2(i).fVerify, _
                                         stProject2(i).arrTarget, stProject2(i).arrTargetXor, 0, stProject2(i).jpeg)
                 End If
 

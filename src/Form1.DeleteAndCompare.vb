@@ -28,14 +28,14 @@ Partial Public Class Form1
             Dim myFileInfo As String() = System.IO.Directory.GetFiles(frompath & "\", "*.*")
             For Each v In myFileInfo
 
-                ' bWaitig only requests the question. Answering Yes clears factivate, which then
+                ' bWaiting only requests the question. Answering Yes clears factivate, which then
                 ' stops every loop at every recursion depth.
-                If bWaitig Then
+                If bWaiting Then
                     If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = _
                         Windows.Forms.DialogResult.Yes Then
                         factivate = False
                     End If
-                    bWaitig = False
+                    bWaiting = False
                 End If
                 If factivate = False Then
                     If msgon = 0 Then myPrintLine(1, "中断しました。")
@@ -54,7 +54,7 @@ Partial Public Class Form1
                     Catch ex As Exception
                     End Try
                 End If
-                ' Lets the form handle clicks during long runs, which is how bWaitig can be set
+                ' Lets the form handle clicks during long runs, which is how bWaiting can be set
                 ' while work is going on.
                 Application.DoEvents()
             Next
@@ -72,12 +72,12 @@ Partial Public Class Form1
             Dim myFileInfo As String() = System.IO.Directory.GetFiles(frompath & "\", "*.*")
             For Each v In myFileInfo
 
-                If bWaitig Then
+                If bWaiting Then
                     If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = _
                         Windows.Forms.DialogResult.Yes Then
                         factivate = False
                     End If
-                    bWaitig = False
+                    bWaiting = False
                 End If
                 If factivate = False Then
                     If msgon = 0 Then myPrintLine(1, "中断しました。")
@@ -125,12 +125,12 @@ Partial Public Class Form1
             myDir2 = System.IO.Directory.GetDirectories(frompath & "\")
             For Each v In myDir2
 
-                If bWaitig Then
+                If bWaiting Then
                     If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = _
                         Windows.Forms.DialogResult.Yes Then
                         factivate = False
                     End If
-                    bWaitig = False
+                    bWaiting = False
                 End If
                 If factivate = False Then
                     If msgon = 0 Then myPrintLine(1, "  中断しました。")
@@ -221,7 +221,7 @@ Partial Public Class Form1
     ''' Returns False if either file can't be opened, if any read throws, or on the first differing
     ''' byte.
     ''' </summary>
-    Public Function checkVrify(file1 As String, ByRef file2 As String) As Boolean
+    Public Function checkVerify(file1 As String, ByRef file2 As String) As Boolean
         Dim BUFF_SIZE As Integer = 1024 * 1024
         ' VB array bounds are upper indices, so each buffer holds BUFF_SIZE + 1 bytes. Only
         ' BUFF_SIZE bytes are read per step.
@@ -319,19 +319,19 @@ Partial Public Class Form1
         Try
             Dim dt As New System.IO.FileInfo(full)
             Dim fext As String = IO.Path.GetExtension(full).ToLower.Replace(".", "")
-            Dim gg As Boolean = False
+            Dim bShrink As Boolean = False
             If fext = "jpg" Or fext = "jpeg" Or fext = "tif" Then
                 ' This bitmap is disposed before the file is opened again below. Image.FromFile
                 ' keeps the file locked until disposal.
-                Using YourBitmap As System.Drawing.Bitmap = CType(System.Drawing.Image.FromFile(full.Replace("\"c, IO.Path.DirectorySeparatorChar)), System.Drawing.Bitmap)
-                    If YourBitmap.Width > size Or YourBitmap.Height > size Then
-                        bmp_w = YourBitmap.Width
-                        bmp_h = YourBitmap.Height
-                        gg = True
+                Using original As System.Drawing.Bitmap = CType(System.Drawing.Image.FromFile(full.Replace("\"c, IO.Path.DirectorySeparatorChar)), System.Drawing.Bitmap)
+                    If original.Width > size Or original.Height > size Then
+                        bmp_w = original.Width
+                        bmp_h = original.Height
+                        bShrink = True
                     End If
                 End Using
             End If
-            If gg = False Then
+            If bShrink = False Then
                 jpegPress = full
                 Exit Function
             End If
@@ -348,14 +348,14 @@ Partial Public Class Form1
             ' Every call writes the same temp.jpg next to the program, so the returned path is
             ' only valid until the next call.
             Dim fpath As String = My.Application.Info.DirectoryPath & "\temp.jpg"
-            Using YourBitmap As System.Drawing.Bitmap = New System.Drawing.Bitmap(w, h)
-                Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(YourBitmap)
+            Using scaled As System.Drawing.Bitmap = New System.Drawing.Bitmap(w, h)
+                Dim g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(scaled)
                 Dim img As New Bitmap(full.Replace("\"c, IO.Path.DirectorySeparatorChar))
                 g.InterpolationMode = System.Drawing.Drawing2D.InterpolationMode.HighQualityBicubic
                 g.DrawImage(img, 0, 0, w, h)
                 img.Dispose()
                 g.Dispose()
-                YourBitmap.Save(fpath.Replace("\"c, IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Jpeg)
+                scaled.Save(fpath.Replace("\"c, IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Jpeg)
                 Dim fi As New IO.FileInfo(fpath)
                 ' The source timestamps are copied so that the scaled copy keeps the original
                 ' dates.
@@ -369,11 +369,11 @@ Partial Public Class Form1
 
     End Function
     ''' <summary>
-    ''' trush = 1 sends the file to the recycle bin. Any exception gives False.
+    ''' trash = 1 sends the file to the recycle bin. Any exception gives False.
     ''' </summary>
-    Private Function myDeleteFile(path As String, Optional trush As Integer = 0) As Boolean
+    Private Function myDeleteFile(path As String, Optional trash As Integer = 0) As Boolean
         Try
-            If trush = 1 Then
+            If trash = 1 Then
                 My.Computer.FileSystem.DeleteFile(path, _
                         Microsoft.VisualBasic.FileIO.UIOption.OnlyErrorDialogs, _
                         Microsoft.VisualBasic.FileIO.RecycleOption.SendToRecycleBin)
@@ -394,7 +394,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Function CopyFolderFileVF(frompath As String, topath As String, foverupdate As Boolean, _
                                         fdelete As Integer, fdelask As Integer, frecycle As Integer, _
-                                        ftimestump As Boolean, fverify As Integer, _
+                                        ftimestamp As Boolean, fverify As Integer, _
                                         arrExt As ArrayList, arrExtXor As ArrayList) As Integer
         Dim fromts As common.ST_DATE
         Dim tots As common.ST_DATE
@@ -450,12 +450,12 @@ Partial Public Class Form1
 
         For Each f In arrFiles
 
-            If bWaitig Then
+            If bWaiting Then
                 If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = _
                     Windows.Forms.DialogResult.Yes Then
                     factivate = False
                 End If
-                bWaitig = False
+                bWaiting = False
             End If
             If factivate = False Then
                 myPrintLine(1, "中断しました。")
@@ -507,7 +507,7 @@ Partial Public Class Form1
                 If chkError = False Then
                     Dim inFile As String = fromPath2 & "\" & fn
                     Dim outFile As String = totopath & "\" & fn
-                    If checkVrify(inFile, outFile) = False Then
+                    If checkVerify(inFile, outFile) = False Then
                         chkError = True
                     End If
                     If chkError Then
@@ -526,29 +526,29 @@ Partial Public Class Form1
             Application.DoEvents()
         Next
         If nerr > 0 Then
-            nunmuch += nerr
+            nUnmatch += nerr
             myPrintLine(1, "  " & nerr.ToString & "個のファイルが違います。")
             myPrintLine(1, "  ")
         End If
 
         chkError = False
 
-        Dim fromfoldes() As String
-        fromfoldes = System.IO.Directory.GetDirectories(fromPath2 & "\")
+        Dim fromFolders() As String
+        fromFolders = System.IO.Directory.GetDirectories(fromPath2 & "\")
         If chkError Then ' エラー発生
             nCopyError(idxTarget) += 1
             Return -1
         End If
-        For Each folderx In fromfoldes ' サブフォルダの処理
+        For Each folderx In fromFolders ' サブフォルダの処理
 
             If INITextIO.isTargetFolder(folderx, arrExt, arrExtXor) = False Then Continue For
             ' toのフォルダ名作る
-            If bWaitig Then
+            If bWaiting Then
                 If MessageBox.Show("中断しますか？", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = _
                     Windows.Forms.DialogResult.Yes Then
                     factivate = False
                 End If
-                bWaitig = False
+                bWaiting = False
             End If
             If factivate = False Then
                 myPrintLine(1, "中断しました。")
@@ -565,7 +565,7 @@ Partial Public Class Form1
                 End If
 
             Next
-            rc = CopyFolderFileVF(folderx, fsubfolder, foverupdate, fdelete, fdelask, frecycle, ftimestump, fverify, arrExt, arrExtXor)
+            rc = CopyFolderFileVF(folderx, fsubfolder, foverupdate, fdelete, fdelask, frecycle, ftimestamp, fverify, arrExt, arrExtXor)
             ' Any non-zero result, such as -999 from a cancel deep down, is passed straight up
             ' without looking at the remaining subfolders.
             If rc <> 0 Then Return rc

@@ -95,9 +95,9 @@ Partial Public Class Form1
         End If
 
         If (CheckBox2.Checked) Then
-            stProject2(idx).fUnmackDelete = 1
+            stProject2(idx).fUnmatchDelete = 1
         Else
-            stProject2(idx).fUnmackDelete = 0
+            stProject2(idx).fUnmatchDelete = 0
         End If
 
         If (CheckBox6.Checked) Then
@@ -113,9 +113,9 @@ Partial Public Class Form1
         End If
 
         If (CheckBox3.Checked) Then ' バックアップ時にタイムスタンプを押す
-            stProject2(idx).fTimeStump = 1
+            stProject2(idx).fTimeStamp = 1
         Else
-            stProject2(idx).fTimeStump = 0
+            stProject2(idx).fTimeStamp = 0
         End If
 
         If (CheckBox4.Checked) Then ' コピー検証を行う

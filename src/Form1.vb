@@ -89,14 +89,14 @@ Partial Public Class Form1
     Dim ncopyall(10000) As Integer
     Dim ndeleteall(10000) As Integer
     Dim ndeldirs(10000) As Integer
-    Dim nunmuch As Integer
+    Dim nUnmatch As Integer
     Dim bRecycle As Boolean
     Dim frompathbk As String = ""
     Dim szCopyTo As String = ""
     Dim bCopyTo As Boolean = True
 
     Dim bThread As Boolean = False
-    Dim bWaitig As Boolean = False
+    Dim bWaiting As Boolean = False
     Dim btabDelete As Boolean = False
 
     Dim nLoopType As Integer

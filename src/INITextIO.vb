@@ -29,13 +29,13 @@ Module INITextIO
         Public szFrom As String
         Public szTo As String
         Public fOverwriteNewDate As Integer
-        Public fUnmackDelete As Integer
+        Public fUnmatchDelete As Integer
         Public fAskDel As Integer
         Public fLoopType As Integer
         Public fLoopTime As String
         Public fLoopWeek As String
         Public fLoopDay As String
-        Public fTimeStump As Integer
+        Public fTimeStamp As Integer
         Public fGo As Integer
         Public zip As Integer
         Public fVerify As Integer
@@ -56,9 +56,9 @@ Module INITextIO
             szFrom = ""
             szTo = ""
             fOverwriteNewDate = 0
-            fUnmackDelete = 0
+            fUnmatchDelete = 0
             fAskDel = 0
-            fTimeStump = 0
+            fTimeStamp = 0
             fGo = 0
             fVerify = 0
             arrTarget = New ArrayList
@@ -83,9 +83,9 @@ Module INITextIO
             szFrom = st.szFrom
             szTo = st.szTo
             fOverwriteNewDate = st.fOverwriteNewDate
-            fUnmackDelete = st.fUnmackDelete
+            fUnmatchDelete = st.fUnmatchDelete
             fAskDel = st.fAskDel
-            fTimeStump = st.fTimeStump
+            fTimeStamp = st.fTimeStamp
             fGo = st.fGo
             fVerify = st.fVerify
 
@@ -282,9 +282,9 @@ Module INITextIO
             End If
             cmn_GetStringCSV(szBufIn, work, 4, ",")
             If work = "0" Or work = "1" Then
-                stProject(nProjects).fUnmackDelete = CInt(Val(work))
+                stProject(nProjects).fUnmatchDelete = CInt(Val(work))
             Else
-                stProject(nProjects).fUnmackDelete = 0
+                stProject(nProjects).fUnmatchDelete = 0
             End If
             cmn_GetStringCSV(szBufIn, work, 5, ",")
             If work.Length = 1 Then
@@ -313,9 +313,9 @@ Module INITextIO
 
             cmn_GetStringCSV(szBufIn, work, 8, ",")
             If work = "0" Or work = "1" Then
-                stProject(nProjects).fTimeStump = CInt(Val(work))
+                stProject(nProjects).fTimeStamp = CInt(Val(work))
             Else
-                stProject(nProjects).fTimeStump = 0
+                stProject(nProjects).fTimeStamp = 0
             End If
             cmn_GetStringCSV(szBufIn, work, 9, ",")
             If work = "0" Or work = "1" Then
@@ -488,11 +488,11 @@ noFile:
                 ' A source, target or name holding a comma is quoted, which cmn_GetStringCSV strips.
                 szBuf = _
                   csvField(stProject(i).szFrom) + "," + csvField(stProject(i).szTo) + "," + stProject(i).fOverwriteNewDate.ToString() + "," + _
-              stProject(i).fUnmackDelete.ToString() + "," + _
+              stProject(i).fUnmatchDelete.ToString() + "," + _
              stProject(i).fLoopType.ToString() + "," + _
               stProject(i).fLoopTime + "," + _
             stProject(i).fLoopWeek + "," + _
-              stProject(i).fTimeStump.ToString() + "," + _
+              stProject(i).fTimeStamp.ToString() + "," + _
               stProject(i).fGo.ToString + "," + _
               csvField(stProject(i).name) + "," + _
         stProject(i).nrireki.ToString() + "," + stProject(i).fVerify.ToString() + "," + "0," + strArr + "," + stProject(i).fAskDel.ToString() + "," + stProject(i).bRecycle.ToString() + "," + stProject(i).zip.ToString() + "," + stProject(i).jpeg.ToString() + "," + stProject(i).fLoopDay + "," + stProject(i).rmode.ToString() + ","

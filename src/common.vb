@@ -626,7 +626,7 @@ Module common
     Public Function Cmn_GetStringCSV(str As String, ByRef buf As String, no As Integer, sep As String) As Integer
         Dim i As Integer
         Dim ns As Integer
-        Dim quatation As Boolean
+        Dim quotation As Boolean
         Dim num As Integer
         Dim tmp As String
         num = 0
@@ -634,38 +634,38 @@ Module common
         If no >= 1 Then
             ns = 1
             tmp = ""
-            quatation = False
+            quotation = False
             For i = 1 To Len(str)
                 If (no = ns) Or (i > Len(str)) Then
                     Exit For
                 End If
                 If Mid(str, i, 1) = ("""") Then
-                    If quatation Then
-                        quatation = False
+                    If quotation Then
+                        quotation = False
 
                     Else
-                        quatation = True
+                        quotation = True
                     End If
                 End If
-                If Mid(str, i, 1) = sep And quatation = False Then
+                If Mid(str, i, 1) = sep And quotation = False Then
                     ns += 1
 
                 End If
 
             Next
             If (ns = no) Then
-                quatation = False
+                quotation = False
                 While i <= Len(str)
 
                     If (Mid(str, i, 1)) = ("""") Then
-                        If quatation Then
-                            quatation = False
+                        If quotation Then
+                            quotation = False
 
                         Else
-                            quatation = True
+                            quotation = True
                         End If
                     End If
-                    If Mid(str, i, 1) = sep And quatation = False Then
+                    If Mid(str, i, 1) = sep And quotation = False Then
                         Exit While
                     End If
 
@@ -1059,28 +1059,28 @@ LINE_END:
     End Function
     Public Function makeZip(szFromPath As String, max As Long, par As Integer, ByRef lfs As ULong) As String
         Dim kei As Long
-        Dim stZippayFileName As String
+        Dim stZipFileName As String
         If GetDirectoryFileSize(szFromPath, max, kei) = False Then
             Return ("")
         End If
         lfs = kei
-        stZippayFileName = makeZip(szFromPath)
-        If stZippayFileName = "" Then
+        stZipFileName = makeZip(szFromPath)
+        If stZipFileName = "" Then
             Return ""
         End If
         Try
 
-            Dim lgfileinfo As New IO.FileInfo(stZippayFileName)
+            Dim lgfileinfo As New IO.FileInfo(stZipFileName)
             If par > 0 Then
                 If lgfileinfo.Length < kei * (par / 100) Then
-                    Return (stZippayFileName)
+                    Return (stZipFileName)
                 End If
             Else
-                Return (stZippayFileName)
+                Return (stZipFileName)
 
             End If
 
-            System.IO.File.Delete(stZippayFileName)
+            System.IO.File.Delete(stZipFileName)
         Catch ex As Exception
         End Try
         Return ("")

@@ -15,7 +15,7 @@ Public Class RulesTest
         Assert.Equal(1, INITextIO.nProjects)
         Dim p = INITextIO.stProject(0)
         Assert.Equal({"/src/元,1", "/dst/先", "日本語の,名前", hours, "0100001", days}, {p.szFrom, p.szTo, p.name, p.fLoopTime, p.fLoopWeek, p.fLoopDay})
-        Assert.Equal({1, 1, 2, 1, 1, 5, 1, 1, 1, 50, 1600, 1}, {p.fOverwriteNewDate, p.fUnmackDelete, p.fLoopType, p.fTimeStump, p.fGo, p.nrireki, p.fVerify, p.fAskDel, p.bRecycle, p.zip, p.jpeg, p.rmode})
+        Assert.Equal({1, 1, 2, 1, 1, 5, 1, 1, 1, 50, 1600, 1}, {p.fOverwriteNewDate, p.fUnmatchDelete, p.fLoopType, p.fTimeStamp, p.fGo, p.nrireki, p.fVerify, p.fAskDel, p.bRecycle, p.zip, p.jpeg, p.rmode})
         Assert.Equal({"jpg", "\docs"}, p.arrTarget.Cast(Of String).ToArray())
         Assert.Equal({"tmp"}, p.arrTargetXor.Cast(Of String).ToArray())
         INITextIO.INITextIO_Write()
@@ -30,7 +30,7 @@ Public Class RulesTest
         INITextIO.INITextIO_Read()
         Assert.Equal(2, INITextIO.nProjects)
         Dim p = INITextIO.stProject(0)
-        Assert.Equal({0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 0, 0}, {p.fOverwriteNewDate, p.fUnmackDelete, p.fLoopType, p.fTimeStump, p.fGo, p.nrireki, p.fVerify, p.fAskDel, p.bRecycle, p.zip, p.jpeg, p.rmode})
+        Assert.Equal({0, 0, 0, 0, 0, 1, 0, 0, 0, 0, 0, 0}, {p.fOverwriteNewDate, p.fUnmatchDelete, p.fLoopType, p.fTimeStamp, p.fGo, p.nrireki, p.fVerify, p.fAskDel, p.bRecycle, p.zip, p.jpeg, p.rmode})
         Assert.Equal({New String("0"c, 24), "0000000", New String("0"c, 31)}, {p.fLoopTime, p.fLoopWeek, p.fLoopDay})
         Assert.Equal("/d", INITextIO.stProject(1).szFrom)
     End Sub
