@@ -27,7 +27,7 @@ Partial Public Class Form1
                 TabControl1.Controls.RemoveAt(n)
                 ' Shifts later entries down one place, so stProject2 stays aligned with the tab
                 ' indexes.
-                For i = n To 9998
+                For i = n To LOGS - 2
                     stProject2(i) = stProject2(i + 1)
                 Next
                 TabControl1.SelectedIndex = 0
@@ -195,11 +195,11 @@ Partial Public Class Form1
     Private Sub saveProject()
         Dim i, idx As Integer
         Dim nori As Integer
-        ' An upper bound of 10000 gives indexes 0 to 10000. Only 0 to 9999 are copied back.
-        Dim st(10000) As ST_PROJECT
+        ' An upper bound of LOGS gives indexes 0 to LOGS. Only 0 to LOGS - 1 are copied back.
+        Dim st(LOGS) As ST_PROJECT
 
         nori = 0
-        For i = 0 To 9999
+        For i = 0 To LOGS - 1
             st(i).init()
         Next
 
@@ -222,21 +222,21 @@ Partial Public Class Form1
             End If
         Next
 
-        For i = 0 To 9999
+        For i = 0 To LOGS - 1
             If stProject(i).szFrom.Length = 0 Or stProject(i).szTo.Length = 0 Then
                 Continue For
             Else
                 st(nori) = stProject(i)
                 nori = nori + 1
-                ' Stops at 10000 entries in total.
-                If nori >= 10000 Then
+                ' Stops at LOGS entries in total.
+                If nori >= LOGS Then
                     Exit For
                 End If
             End If
         Next
 
         nProjects = nori
-        For i = 0 To 9999
+        For i = 0 To LOGS - 1
             stProject(i) = st(i)
         Next
 
@@ -333,9 +333,9 @@ Partial Public Class Form1
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
         Dim frm As New Form2a
         Dim n, idx As Integer
-        Dim binc(10000) As Integer
+        Dim binc(LOGS) As Integer
         Dim i, j As Integer
-        Dim sttmp(10000) As ST_PROJECT
+        Dim sttmp(LOGS) As ST_PROJECT
 
         ' factivate is set while a copy runs, as the closing check shows, so the job list is not
         ' reordered then.
@@ -354,7 +354,7 @@ Partial Public Class Form1
         End If
 
         ' Reordering reads from this snapshot, because stProject is overwritten in place below.
-        For i = 0 To 9999
+        For i = 0 To LOGS - 1
             sttmp(i).copy(stProject(i))
             szMSG(i) = ""
         Next

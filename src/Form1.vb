@@ -75,10 +75,10 @@ Partial Public Class Form1
     Dim my_dlg_TreeView1_Clear As New pt_dlg_TreeView1_Clear(AddressOf _dlg_TreeView1_Clear)
     Dim my_dlg_setNode As New pt_dlg_setNode(AddressOf _dlg_setNode)
 
-    Dim nDeleteError(10000) As Integer
-    Dim nCopyError(10000) As Integer
-    Dim nVError(10000) As Integer
-    Dim szMSG(10000) As String
+    Dim nDeleteError(LOGS) As Integer
+    Dim nCopyError(LOGS) As Integer
+    Dim nVError(LOGS) As Integer
+    Dim szMSG(LOGS) As String
 
     Dim rcReEnter As Boolean = True
 
@@ -86,9 +86,9 @@ Partial Public Class Form1
     Dim bTimer As Boolean = False
     Dim factivate As Boolean = False
 
-    Dim ncopyall(10000) As Integer
-    Dim ndeleteall(10000) As Integer
-    Dim ndeldirs(10000) As Integer
+    Dim ncopyall(LOGS) As Integer
+    Dim ndeleteall(LOGS) As Integer
+    Dim ndeldirs(LOGS) As Integer
     Dim nUnmatch As Integer
     Dim bRecycle As Boolean
     Dim frompathbk As String = ""

@@ -7,7 +7,7 @@ Module INITextIO
     Public logNo As Integer = 0
     ''' <summary>
     ''' Arrays declared with upper bound LOGS have LOGS + 1 slots; the init, reset and write loops
-    ''' walk indices 0 to 9999.
+    ''' walk indices 0 to LOGS - 1.
     ''' </summary>
     Public Const LOGS As Integer = 10000
     Public stProject(LOGS) As ST_PROJECT
@@ -185,7 +185,7 @@ Module INITextIO
         End Function
     End Structure
     Public Sub resetProject()
-        For i As Integer = 0 To 9999
+        For i As Integer = 0 To LOGS - 1
             stProject2(i).init()
         Next i
     End Sub
@@ -232,7 +232,7 @@ Module INITextIO
     Public Function INITextIO_Read() As Boolean
 
         ' Clears every slot first so jobs from an earlier load do not survive in unused slots.
-        For i As Integer = 0 To 9999
+        For i As Integer = 0 To LOGS - 1
             stProject(i).init()
         Next i
         INITextIO_Read = False
@@ -464,7 +464,7 @@ noFile:
         Dim i As Integer
         ' Writes in slot order, so a job moved by INITextIO_Reform comes first. A slot is skipped
         ' only when both source and target are empty.
-        For i = 0 To 9999
+        For i = 0 To LOGS - 1
 
             If stProject(i).szTo = "" And stProject(i).szFrom = "" Then
             Else

@@ -182,7 +182,7 @@ Module common
 
     Const DEF_K As Double = 1024.0 '2 ^ 10
     Const DEF_M As Double = DEF_K * DEF_K
-    Const DEF_G As Double = 1073741824.0 '2 ^ 30
+    Const DEF_G As Double = DEF_M * DEF_K '2 ^ 30
     Const DEF_T As Double = DEF_G * DEF_K
 
     Public Function byteToGbyte(ByVal val As UInt64) As String
@@ -311,7 +311,7 @@ Module common
         Return (time2)
 
     End Function
-    Dim wareki_base() As ST_WAREKI = New ST_WAREKI(10) {}
+    Dim wareki_base() As ST_WAREKI = New ST_WAREKI(WAREKI_MAXINDEX) {}
     Dim wareki_entry As Integer
     Const WAREKI_MAXINDEX As Integer = 10
 
