@@ -398,7 +398,6 @@ Partial Public Class Form1
                                         arrExt As ArrayList, arrExtXor As ArrayList) As Integer
         Dim fromts As common.ST_DATE
         Dim tots As common.ST_DATE
-        Dim msg2 As String = frompath & " → " & topath
 
         Invoke(my_dlg_TextBox6_Text, frompath)
         Invoke(my_dlg_TextBox7_Text, "べリファイ数 " & Format(ncopyall(idxTarget), "0"))

@@ -66,7 +66,6 @@ Partial Public Class Form1
 
     Private Sub saveTab(idx As Integer)
         Dim szMSG As String
-        Dim i, n As Integer
         Dim ar_name As ArrayList
         Dim name As String
 
@@ -86,7 +85,6 @@ Partial Public Class Form1
         stProject2(idx).name = cmn_SanitizeLine(TextBox3.Text)
         stProject2(idx).szFrom = TextBox1.Text
         stProject2(idx).szTo = TextBox2.Text
-        stProject2(idx).name = cmn_SanitizeLine(TextBox3.Text)
 
         If (CheckBox1.Checked) Then
             stProject2(idx).fOverwriteNewDate = 1
@@ -168,7 +166,7 @@ Partial Public Class Form1
             ' Only ASCII spaces are trimmed.
             szMSG = szMSG.Trim(" "c)
             If szMSG.Length > 0 Then
-                If CStr(Microsoft.VisualBasic.Left(szMSG, 1)) = "/" Then
+                If Microsoft.VisualBasic.Left(szMSG, 1) = "/" Then
                     szMSG = Mid(szMSG, 2)
                     If szMSG.Length > 0 Then
                         stProject2(idx).arrTargetXor.Add(szMSG)
@@ -332,7 +330,7 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub Button4_Click(sender As Object, e As EventArgs) Handles Button4.Click
         Dim frm As New Form2a
-        Dim n, idx As Integer
+        Dim n As Integer
         Dim binc(LOGS) As Integer
         Dim i, j As Integer
         Dim sttmp(LOGS) As ST_PROJECT
@@ -451,8 +449,6 @@ Partial Public Class Form1
             Exit Sub
         End If
 
-        Dim nbase As Integer = CInt(arrDir(arrDir.Count - 1))
-
         Dim frm As New Form8
         Call frm.CreateDlg(Me, szdir, arrDir)
     End Sub
@@ -462,7 +458,7 @@ Partial Public Class Form1
 #Region "初期化／終了"
 
     Private Sub Form1_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        Dim i, cnt As Integer
+        Dim i As Integer
 
         If factivate Then
             System.Windows.Forms.MessageBox.Show("処理中です。中断してから終了してください。", Me.Text,
@@ -490,7 +486,6 @@ Partial Public Class Form1
 
     Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim i As Integer
-        Dim sttmp As ST_DATE
         myPath = My.Application.Info.DirectoryPath
 
 
@@ -514,7 +509,6 @@ Partial Public Class Form1
         ComboBox1.Items.Add("曜日バッチ処理")
         ComboBox1.Items.Add("日付バッチ処理")
 
-        Dim szName = myPath + "\env.txt"
         Call INITextIO_Read()
         Call INITextIO_EnvRead(myPath)
 
@@ -534,15 +528,6 @@ Partial Public Class Form1
         showProject(0)
 
         Call resetListView()
-
-        Dim height As Integer
-        Dim width As Integer
-        Dim data As Integer
-        Dim pt As Point = TreeView1.Location
-
-        height = TreeView1.Height
-        width = Me.Width
-        data = TextBox7.Width
 
         ' With nTreeView 0, the form narrows to Label9's width and Button13 is shown.
         If nTreeView = 0 Then
@@ -839,8 +824,8 @@ Partial Public Class Form1
 
         ' Only the first dropped item is used, and only if it is a folder. Dropped files are
         ' ignored.
-        If System.IO.Directory.Exists(fileName(0).ToString) Then
-            TextBox1.Text = fileName(0).ToString
+        If System.IO.Directory.Exists(fileName(0)) Then
+            TextBox1.Text = fileName(0)
         End If
 
     End Sub
@@ -859,8 +844,8 @@ Partial Public Class Form1
         fileName = CType(e.Data.GetData(DataFormats.FileDrop, False),
                 System.String())
 
-        If System.IO.Directory.Exists(fileName(0).ToString) Then
-            TextBox2.Text = fileName(0).ToString
+        If System.IO.Directory.Exists(fileName(0)) Then
+            TextBox2.Text = fileName(0)
         End If
 
     End Sub

@@ -188,26 +188,18 @@ Module common
     Public Function byteToGbyte(ByVal val As UInt64) As String
 
         If (val > DEF_T) Then
-            Dim du As Double
-            du = CDbl(val) / DEF_T
             Return ((val / DEF_T).ToString("0.00") & "Tbyte")
         End If
 
         If (val > DEF_G) Then
-            Dim gbyte As Double
-            gbyte = CDbl(val) / DEF_G
             Return ((val / DEF_G).ToString("0.00") & "Gbyte")
         End If
 
         If (val > DEF_M) Then
-            Dim mbyte As Double
-            mbyte = CDbl(val) / DEF_M
             Return ((val / DEF_M).ToString("0.0") & "Mbyte")
         End If
 
         If (val > DEF_K) Then
-            Dim kbyte As Double
-            kbyte = CDbl(val) / DEF_K
             Return ((val / DEF_K).ToString("0.0") & "Kbyte")
         End If
         Return (val.ToString + "Byte")
@@ -1168,7 +1160,6 @@ LINE_END:
 
         'ランダムな英数字文字列を生成する
         Public Shared Function CreateRandomString(ByVal intKeyLen As Integer) As String
-            Dim rtnStr As String = ""
             Dim tmpStr As String = ""
             While Len(tmpStr) < intKeyLen
                 Dim w_val As String = Chr(RollDice(75) + 47)
@@ -1177,8 +1168,7 @@ LINE_END:
                         tmpStr += w_val
                 End Select
             End While
-            rtnStr = tmpStr
-            Return rtnStr
+            Return tmpStr
         End Function
     End Class
 
