@@ -7,7 +7,7 @@ Partial Public Class Form1
     ''' Runs on the worker thread, so every form control is read or changed through Me.Invoke with
     ''' the delegates above. It always returns 0, and the outcome is shown in the messages and logs.
     ''' </summary>
-    Private Function RealTimeControl2(worker As System.ComponentModel.BackgroundWorker, e As System.ComponentModel.DoWorkEventArgs) As Long
+    Private Function CopyAllTabs(worker As System.ComponentModel.BackgroundWorker, e As System.ComponentModel.DoWorkEventArgs) As Long
         Dim i As Integer
         Dim d_start As ST_DATE
         Dim d_end As ST_DATE
@@ -231,9 +231,9 @@ Partial Public Class Form1
                                 oldi = arr(arr.Count - 1)
                                 start_y = arr(arr.Count - 1) + 1
                                 Try
-                                    Dim O2 As String = sz_from + "\" + arr(0).ToString
-                                    Dim N2 As String = sz_from + "\" + start_y.ToString
-                                    Rename(O2, N2)
+                                    Dim szOldest As String = sz_from + "\" + arr(0).ToString
+                                    Dim szNewest As String = sz_from + "\" + start_y.ToString
+                                    Rename(szOldest, szNewest)
                                 Catch ex As Exception
                                     Call myPrintLine(1, "  ※ " + sz_from + "履歴用フォルダの作成に失敗しました。 このフォルダのコピーを中断しました。")
                                     nCopyError(idxTarget) += 1
@@ -480,7 +480,7 @@ Partial Public Class Form1
 
         Me.Invoke(my_dlg_TabControl1_Enabled, False)
 
-        e.Result = RealTimeControl2(bw2, e)
+        e.Result = CopyAllTabs(bw2, e)
 
         Me.Invoke(my_dlg_TabControl1_Enabled, True)
         bThread = False

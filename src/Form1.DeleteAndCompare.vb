@@ -429,7 +429,7 @@ Partial Public Class Form1
 
         Dim arrFiles As String()
         Dim fn As String
-        Dim ndateTest As Date
+        Dim ndateTo As Date
         Dim ndateFrom As Date
         Dim rc As Integer
         Dim fsubfolder As String
@@ -470,21 +470,21 @@ Partial Public Class Form1
             If System.IO.File.Exists(totopath & "\" & fn) Then
                 newfile = True
                 ndateFrom = FileDateTime(f)
-                ndateTest = FileDateTime(totopath & "\" & fn)
-                fromts.year = ndateTest.Year
-                fromts.month = ndateTest.Month
-                fromts.day = ndateTest.Day
-                fromts.hour = ndateTest.Hour
-                fromts.minute = ndateTest.Minute
-                fromts.second = ndateTest.Second
+                ndateTo = FileDateTime(totopath & "\" & fn)
+                tots.year = ndateTo.Year
+                tots.month = ndateTo.Month
+                tots.day = ndateTo.Day
+                tots.hour = ndateTo.Hour
+                tots.minute = ndateTo.Minute
+                tots.second = ndateTo.Second
 
-                tots.year = ndateFrom.Year
-                tots.month = ndateFrom.Month
-                tots.day = ndateFrom.Day
-                tots.hour = ndateFrom.Hour
-                tots.minute = ndateFrom.Minute
-                tots.second = ndateFrom.Second
-                If common.datecmp(tots, fromts) = 0 Then
+                fromts.year = ndateFrom.Year
+                fromts.month = ndateFrom.Month
+                fromts.day = ndateFrom.Day
+                fromts.hour = ndateFrom.Hour
+                fromts.minute = ndateFrom.Minute
+                fromts.second = ndateFrom.Second
+                If common.datecmp(fromts, tots) = 0 Then
                 End If
             End If
 

@@ -65,9 +65,9 @@ Partial Public Class Form1
     End Sub
 
     Private Sub saveTab(idx As Integer)
-        Dim szMSG As String
-        Dim ar_name As ArrayList
-        Dim name As String
+        Dim szEntry As String
+        Dim arFilter As ArrayList
+        Dim szFilter As String
 
         If idx < 0 Then
             idx = TabControl1.SelectedIndex
@@ -157,22 +157,22 @@ Partial Public Class Form1
         ' Full-width commas also separate entries. An entry starting with "/" goes to the
         ' exclusion list without the slash. For example, "*.txt, /tmp" gives arrTarget "*.txt" and
         ' arrTargetXor "tmp". A lone "/" is dropped.
-        name = TextBox9.Text.Replace("，", ",")
-        ar_name = New ArrayList
-        Cmn_GetStringCSV_STRING(name, ",", ar_name)
+        szFilter = TextBox9.Text.Replace("，", ",")
+        arFilter = New ArrayList
+        Cmn_GetStringCSV_STRING(szFilter, ",", arFilter)
         stProject2(idx).arrTarget.Clear()
         stProject2(idx).arrTargetXor.Clear()
-        For Each szMSG In ar_name
+        For Each szEntry In arFilter
             ' Only ASCII spaces are trimmed.
-            szMSG = szMSG.Trim(" "c)
-            If szMSG.Length > 0 Then
-                If Microsoft.VisualBasic.Left(szMSG, 1) = "/" Then
-                    szMSG = Mid(szMSG, 2)
-                    If szMSG.Length > 0 Then
-                        stProject2(idx).arrTargetXor.Add(szMSG)
+            szEntry = szEntry.Trim(" "c)
+            If szEntry.Length > 0 Then
+                If Microsoft.VisualBasic.Left(szEntry, 1) = "/" Then
+                    szEntry = Mid(szEntry, 2)
+                    If szEntry.Length > 0 Then
+                        stProject2(idx).arrTargetXor.Add(szEntry)
                     End If
                 Else
-                    stProject2(idx).arrTarget.Add(szMSG)
+                    stProject2(idx).arrTarget.Add(szEntry)
                 End If
             End If
         Next
@@ -479,7 +479,7 @@ Partial Public Class Form1
             nZenLists = nZenLists + 1
         Next
 
-        ' env.txtを上書き
+        ' env.iniを上書き
         Call INITextIO_EnvWrite()
 
     End Sub
@@ -725,14 +725,14 @@ Partial Public Class Form1
 
                         Dim i As Integer
                         ' Scans the rest of the current day. Reaching hour 24 moves to the next
-                        ' day and restarts the outer loop at label 10.
+                        ' day and restarts the outer loop.
                         For i = 0 To 23
 
                             If stdTime.hour = 24 Then
                                 stdTime.hour = 0
                                 Call Cmn_GetForeDay(stdTime, 1)
                                 Call Cmn_GetWarekiData(stdTime)
-                                GoTo 10
+                                Continue Do
                             End If
 
                             If st.isSetTime(stdTime.hour) = True Then
@@ -741,7 +741,6 @@ Partial Public Class Form1
                             End If
                             stdTime.hour += 1
                         Next
-10:
                     Loop
 
             End Select
