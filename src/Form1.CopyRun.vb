@@ -113,10 +113,8 @@ Partial Public Class Form1
         Next
 
         Dim nSelType As Integer
-        Dim szLoop As String
 
         nSelType = Me.Invoke(my_dlg_ComboBox1_SelectedIndex)
-        szLoop = Me.Invoke(my_dlg_TextBox5_Text)
 
         ' When a schedule (index 1 or 2) is chosen and the timer is not already running, nothing
         ' is copied now. The loop settings are read from the form and the timer is started

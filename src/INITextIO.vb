@@ -102,7 +102,6 @@ Module INITextIO
             '//[0.9.8]履歴
             nrireki = st.nrireki
             rmode = st.rmode
-            bRecycle = st.bRecycle
 
 
             szPassword = st.szPassword
